@@ -64,7 +64,7 @@ Friend Class LandadorApplication
         Dim err As String = String.Empty
         ' Drops the connection name and its dot before parsing, e.g. "PLC1.DB4.DBW7" becomes
         ' "DB4.DBW7".
-        Dim itemOld As String = item.Replace(chunks(0) & ".", String.Empty)
+        Dim itemOld As String = item.Substring(chunks(0).Length + 1)
         Dim var As Variabile = DriverProtocollo.GetVarFromString(con.CpuType, itemOld, err)
 
         If var Is Nothing Then
@@ -82,7 +82,7 @@ Friend Class LandadorApplication
         End SyncLock
 
         'aggiorna nodo subnodi per visualizzazione albero
-        FormMain.GetNodoConnessione(con).SubnodesToUpdate = True
+        If FormMain IsNot Nothing Then FormMain.GetNodoConnessione(con).SubnodesToUpdate = True
 
         Return var
     End Function
@@ -95,7 +95,7 @@ Friend Class LandadorApplication
             con.Variabili.Remove(var)
         End SyncLock
         'aggiorna nodo subnodi per visualizzazione albero
-        FormMain.GetNodoConnessione(con).SubnodesToUpdate = True
+        If FormMain IsNot Nothing Then FormMain.GetNodoConnessione(con).SubnodesToUpdate = True
     End Sub
 
     Friend Overloads Overrides Sub Init(ByVal isSoftwareLicense As Boolean, ByVal isHardwareLicense As Boolean)

@@ -22,8 +22,9 @@ Module modMain
     Public Sub Main()
 
         ' A non-interactive session means the process was started by the service control manager,
-        ' so no window is shown.
-        If (System.Environment.UserInteractive = False) Then
+        ' so no window is shown. Mono reports every session as non-interactive: there a service
+        ' runs under mono-service, whose own exe is then the first command-line argument.
+        If (System.Environment.UserInteractive = False) AndAlso (Type.GetType("Mono.Runtime") Is Nothing OrElse Environment.GetCommandLineArgs()(0).EndsWith("mono-service.exe")) Then
             'Avvio come service
             mLandadorApplication.InitService(True, True)
         Else

@@ -1098,7 +1098,7 @@ Namespace Driver
                                 Dim value2(lista(varCounter).Length - 1) As Int64
                                 Dim valByte(7) As Byte
                                 For i As Integer = 0 To value2.Length - 1
-                                    Array.Copy(bytesValue, i * 4, valByte, 0, 8)
+                                    Array.Copy(bytesValue, i * 8, valByte, 0, 8)
                                     Array.Reverse(valByte)
                                     value2(i) = BitConverter.ToInt64(valByte, 0)
                                 Next
@@ -1122,7 +1122,7 @@ Namespace Driver
                                 Dim value2(lista(varCounter).Length - 1) As UInt64
                                 Dim valByte(7) As Byte
                                 For i As Integer = 0 To value2.Length - 1
-                                    Array.Copy(bytesValue, i * 4, valByte, 0, 8)
+                                    Array.Copy(bytesValue, i * 8, valByte, 0, 8)
                                     Array.Reverse(valByte)
                                     value2(i) = BitConverter.ToUInt64(valByte, 0)
                                 Next
@@ -1360,7 +1360,7 @@ Namespace Driver
                                 Dim value2(lista(varCounter).Length - 1) As Double
                                 Dim valByte(7) As Byte
                                 For i As Integer = 0 To value2.Length - 1
-                                    Array.Copy(bytesValue, i * 4, valByte, 0, 8)
+                                    Array.Copy(bytesValue, i * 8, valByte, 0, 8)
                                     Array.Reverse(valByte)
                                     value2(i) = BitConverter.ToDouble(valByte, 0)
                                 Next
@@ -1443,7 +1443,7 @@ Namespace Driver
         Private Function numeroElementi(ByVal var1 As Variabile, ByVal var2 As Variabile, ByVal maxElements As Integer) As UInt16
             Dim n As UInt16
             Try
-                If (var1.Tipo = ProtocolArea.S_S7_TIMER OrElse var1.Tipo = ProtocolArea.S_S7_COUNTER) Then ' per il timer il numero di bytes da leggere è il doppio
+                If (var1.Tipo = ProtocolArea.Timer OrElse var1.Tipo = ProtocolArea.Counter) Then ' per il timer il numero di bytes da leggere è il doppio
                     ' Timer and counter addresses count 2-byte elements. Example: var1 at 3, var2
                     ' at 5 with 2 bytes gives 5 - 3 + 2 \ 2 = 3 elements.
                     n = CUShort(var2.Indirizzo - var1.Indirizzo + ((var2.NumeroBytes) \ 2)) '// e gli indirizzi raddoppiano
@@ -1680,8 +1680,9 @@ Namespace Driver
                     ' progress is cleared and its value is handed back through WriteValue before
                     ' reconnecting, so the pending value is not lost with the connection.
                     If varmio.InScrittura Then
+                        Dim valoreDaScrivere As Object = var.ValueToWrite
                         varmio.InScrittura = False
-                        varmio.WriteValue(var.ValueToWrite)
+                        varmio.WriteValue(valoreDaScrivere)
                     End If
                     Disconnetti()
                     Me.Connetti()
@@ -1743,7 +1744,7 @@ Namespace Driver
                 For i As Integer = mVariabileCorrente + 1 To mVariabiliOrdinate.Count - 1
                     var2 = VariabiliOrdinate(i)
                     If var2.Tipo <> var.Tipo OrElse var2.Status = StatoEnum.Errore OrElse var2.Scrivi _
-                    OrElse (var.Tipo = ProtocolArea.S_S7_DATA_BLOCK AndAlso var.DataBlock <> var2.DataBlock) Then Exit For '  le variabili non sono dello stesso tipo
+                    OrElse (var.Tipo = ProtocolArea.DataBlock AndAlso var.DataBlock <> var2.DataBlock) Then Exit For '  le variabili non sono dello stesso tipo
                     elementi = numeroElementi(var, var2, mMaxByteData)
                     If elementi = 0 Then Exit For
                     ' The span is measured from the first variable's start to the end of var2, so
@@ -2120,7 +2121,7 @@ Namespace Driver
         ''' <summary>
         ''' Returns a new list, empty when no variable has that area name.
         ''' </summary>
-        Default Public ReadOnly Property VariabiliFiltrate(ByVal name As String) As List(Of Variabile)
+        Default Public ReadOnly Property Item(ByVal name As String) As List(Of Variabile)
             Get
                 Dim result As New List(Of Variabile)
                 Dim variable As Variabile
@@ -2130,6 +2131,12 @@ Namespace Driver
                     End If
                 Next
                 Return result
+            End Get
+        End Property
+
+        Public ReadOnly Property Variables(ByVal name As String) As List(Of Variabile)
+            Get
+                Return Item(name)
             End Get
         End Property
 

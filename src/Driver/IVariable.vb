@@ -46,6 +46,10 @@ Namespace Driver
         ReadOnly Property TipoDatiToString() As String
         Property Dynamic() As Boolean
         Property Description() As String
+        Property Name() As String
+        Property Value() As Object
+        Property Datatype() As ProtocolDataType
+        Property Length() As Integer
         Event Updated(ByVal sender As Object, ByVal e As EventArgs)
     End Interface
 End Namespace

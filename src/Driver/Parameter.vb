@@ -31,7 +31,7 @@ Friend Class Parameter
                 ' value.
                 mValue.Add(Nothing)
 
-            Case ParameterType.SourceTSAP, ParameterType.DestinationTSAP
+            Case ParameterType.TSAP_IDcallingTSAP, ParameterType.TSAP_IDcalledTSAP
                 mValue.Add(Nothing)
                 mValue.Add(Nothing)
 

@@ -25,11 +25,17 @@ Public Class Project
     ''' </summary>
     Private WithEvents mSlaves As New ModbusSlaves()
 
-    Private mMappings As New List(Of Mapping)
-    Private mDictionaryVars As New Dictionary(Of Variable, Mapping)
+    Private mMappings As New List(Of Landador.Mapping.Mapping)
+    Private mDictionaryVars As New Dictionary(Of Variable, Landador.Mapping.Mapping)
 
     Private mDatabaseProject As New Landador.Database.Driver.DatabaseProject
-    Private mDatabaseMappings As New List(Of Mapping)
+    Private mDatabaseMappings As New List(Of Landador.Mapping.Mapping)
+
+    Private ReadOnly Property LandadorApplication As Landador.LandadorApplication
+        Get
+            Return modMain.LandadorApplication
+        End Get
+    End Property
 
     ''' <summary>
     ''' The setter ignores the value, so this always returns the application name. Version and
@@ -188,12 +194,13 @@ Public Class Project
         End Get
     End Property
 
-    Public ReadOnly Property Mappings As System.Collections.Generic.List(Of Mapping) Implements ModbusUI.IModbusSlaveProject.Mappings
+    Public ReadOnly Property Mappings As System.Collections.Generic.List(Of Landador.Mapping.Mapping) Implements ModbusUI.IModbusSlaveProject.Mappings
         Get
             Return mMappings
         End Get
     End Property
-    Public ReadOnly Property DictionaryVars As Dictionary(Of Variable, Mapping) Implements ModbusUI.IModbusSlaveProject.DictionaryVars
+    <Xml.Serialization.XmlIgnore>
+    Public ReadOnly Property DictionaryVars As Dictionary(Of Variable, Landador.Mapping.Mapping) Implements ModbusUI.IModbusSlaveProject.DictionaryVars
         Get
             Return mDictionaryVars
         End Get
@@ -212,8 +219,8 @@ Public Class Project
     ''' side both resolve. The two sides are then linked to each other.
     ''' </summary>
     Private Sub checkMBSlaveMappings()
-        Dim mappingItem As Mapping
-        Dim mappingToDelete As New List(Of Mapping)
+        Dim mappingItem As Landador.Mapping.Mapping
+        Dim mappingToDelete As New List(Of Landador.Mapping.Mapping)
         mDictionaryVars.Clear()
         For Each mappingItem In mMappings
             Dim varS7 = getS7Var(mappingItem.ParametersMap1)
@@ -246,7 +253,7 @@ Public Class Project
         Dim mbVarsToRemove = New List(Of Variable)
         ' After this pass, every variable left in a slave memory area is a key of DictionaryVars.
         For Each slave In mSlaves
-            For Each item In slave.MemoryAreas
+            For Each item As MemoryArea In slave.MemoryAreas
                 mbVarsToRemove.Clear()
                 For Each var In item.Variables
                     If Not mDictionaryVars.ContainsKey(var) Then
@@ -266,8 +273,8 @@ Public Class Project
     ''' later mapping is dropped, so the first mapping to a variable wins.
     ''' </summary>
     Private Sub checkDatabaseMappings()
-        Dim mappingItem As Mapping
-        Dim mappingToDelete As New List(Of Mapping)
+        Dim mappingItem As Landador.Mapping.Mapping
+        Dim mappingToDelete As New List(Of Landador.Mapping.Mapping)
         DatabaseProject.DictionaryVars.Clear()
         For Each mappingItem In mDatabaseMappings
             Dim varS7 = getS7Var(mappingItem.ParametersMap1)
@@ -361,7 +368,7 @@ Public Class Project
         End Set
     End Property
 
-    ReadOnly Property DatabaseMappings As List(Of Mapping)
+    ReadOnly Property DatabaseMappings As List(Of Landador.Mapping.Mapping)
         Get
             Return mDatabaseMappings
         End Get

@@ -58,6 +58,17 @@ Namespace Driver
         TYPE_ARRAY_LWORD
         TYPE_ARRAY_ULINT
         TYPE_ARRAY_LREAL
+        ' Types named by the S7 import (frmImportS7); appended, so the stored values above stay.
+        BIT_BIT
+        BIT_BIT_OLD
+        BIT_BIT_LM
+        BIT_BIT_LM_OLD
+        BIT_ARRAY
+        BIT_ARRAY_LM
+        BIT_ARRAY_LM_OLD
+        TYPE_ARRAY
+        TYPE_ARRAY_OF_DEFINED_STRUCT
+        TYPE_STRUCT
     End Enum
 
 End Namespace

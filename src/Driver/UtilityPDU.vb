@@ -26,7 +26,7 @@ Friend Class UtilityPDU
             Case PDU_ParameterCode.OpenS7connection : Return "Open S7 connection (0x" & code.ToString("X2") & ")"
             Case PDU_ParameterCode.Read : Return "Read (0x" & code.ToString("X2") & ")"
             Case PDU_ParameterCode.Write : Return "Write (0x" & code.ToString("X2") & ")"
-            Case PDU_ParameterCode.StartSSL : Return "SSL (0x" & code.ToString("X2") & ")"
+            Case PDU_ParameterCode.SSL : Return "SSL (0x" & code.ToString("X2") & ")"
             Case Else : Return "0x" & code.ToString("X2")
         End Select
     End Function

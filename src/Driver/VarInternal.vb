@@ -19,6 +19,12 @@ Namespace Driver
         Private mParent As Object = Nothing
         Private ReadOnly mIsRoot As Boolean
 
+        Private ReadOnly Property LandadorApplication As Landador.LandadorApplication
+            Get
+                Return modMain.LandadorApplication
+            End Get
+        End Property
+
         Public Sub New(name As String, description As String, isWritable As Boolean, initialValue As Object, parent As IParentObject)
             Me.New(name, description, isWritable, initialValue, parent, False)
         End Sub

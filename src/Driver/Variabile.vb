@@ -298,7 +298,7 @@ Public Class Variabile
 
 #Region " Proprieta' varie "
 
-    Public Property Name() As String
+    Public Property Name() As String Implements IVariable.Name
         Get
             Return mName
 
@@ -363,7 +363,7 @@ Public Class Variabile
 #Region " Value "
 
     <XmlIgnore> _
-    Public Property Value() As Object
+    Public Property Value() As Object Implements IVariable.Value
         Get
             Return mValore
 
@@ -437,26 +437,26 @@ Public Class Variabile
                     tmpYear = tmpYear + 1900
                 End If
                 Dim tmpMonth As Integer = BCD2Integer(bytes(1), 0)
-                If tmpMonth < 1 AndAlso tmpMonth > 12 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
+                If tmpMonth < 1 OrElse tmpMonth > 12 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
                 Dim tmpDay As Integer = BCD2Integer(bytes(2), 0)
-                If tmpDay < 1 AndAlso tmpDay > 31 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
+                If tmpDay < 1 OrElse tmpDay > 31 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
                 Dim tmpHour As Integer = BCD2Integer(bytes(3), 0)
-                If tmpHour < 0 AndAlso tmpHour > 23 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
+                If tmpHour < 0 OrElse tmpHour > 23 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
                 Dim tmpMinute As Integer = BCD2Integer(bytes(4), 0)
-                If tmpMinute < 0 AndAlso tmpMinute > 59 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
+                If tmpMinute < 0 OrElse tmpMinute > 59 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
                 Dim tmpSecond As Integer = BCD2Integer(bytes(5), 0)
-                If tmpSecond < 0 AndAlso tmpSecond > 59 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
+                If tmpSecond < 0 OrElse tmpSecond > 59 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
                 Dim tmpMillisecond As Integer = BCD2Integer(bytes(7), bytes(6))
                 ' The last two bytes hold three millisecond digits followed by a weekday digit, as
                 ' the write side builds them. Dividing by 10 drops the weekday. For example, 123
                 ' ms on a Sunday is stored as 1231, and 1231 \ 10 = 123.
                 tmpMillisecond = tmpMillisecond \ 10 ' divide per 10 perchèrappresenta in decine di millisecondi
-                If tmpMillisecond < 0 AndAlso tmpMillisecond > 999 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
+                If tmpMillisecond < 0 OrElse tmpMillisecond > 999 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
                 ' A field that no real date can hold, such as month 13, makes this DateTime
                 ' constructor throw.
@@ -1035,6 +1035,7 @@ Public Class Variabile
                                 objarray(i) = CByte(s(i))
                                 objByte(i) = objarray(i)
                             Next
+                            Array.Reverse(objByte)
                             valueToWrite = objarray
                             bytesToWrite = objByte
                         Else
@@ -1536,7 +1537,7 @@ Public Class Variabile
 
     End Property
 
-    Public Property Datatype() As ProtocolDataType
+    Public Property Datatype() As ProtocolDataType Implements IVariable.Datatype
         Get
             Return mTipoDati
         End Get
@@ -1645,6 +1646,15 @@ Public Class Variabile
         End Get
     End Property
 
+    ''' <summary>
+    ''' Default form of NotazioneSiemens(cpuType): var(cpuType) gives the address text.
+    ''' </summary>
+    Default Public ReadOnly Property Item(cpuType As CpuTypes) As String
+        Get
+            Return NotazioneSiemens(cpuType)
+        End Get
+    End Property
+
     Public ReadOnly Property ProtocolAreaToString() As String
         Get
             ' mTipo must fit in a Byte (0..255), or the conversion throws.
@@ -1663,7 +1673,7 @@ Public Class Variabile
 
 #Region " Lunghezza stringa o array "
 
-    Public Property Length() As Integer
+    Public Property Length() As Integer Implements IVariable.Length
         Get
             Return mLength
 

@@ -81,6 +81,8 @@ Friend Class frmImportS7
                     Try
                         newDataType = CType([Enum].Parse(GetType(ProtocolDataType), st), ProtocolDataType)
                     Catch ex As Exception
+                        mLandadorApplication.Logger.WriteError(String.Format(Risorse.TestiCommon.ImportRow, r) & Risorse.TestiComuni.TipoDato & Risorse.TestiCommon.ImportErrorNotCompatible & " - """ & v.Name & """", True)
+                        Continue For
                     End Try
 
                     '--------------------------------------------------
@@ -91,7 +93,7 @@ Friend Class frmImportS7
                             Case ProtocolDataType.BIT_BIT, ProtocolDataType.BIT_BIT_OLD, ProtocolDataType.BIT_BIT_LM, ProtocolDataType.BIT_BIT_LM_OLD
                             Case Else
                                 s = String.Format("{1}{0}" & Risorse.TestiCommon.ImportErrorNotCompatible, v.Name, v.TipoDati) & Risorse.TestiComuni.TipoDato
-                                mLandadorApplication.Logger.WriteError(String.Format(Risorse.TestiCommon.ImportRow, r) & Risorse.TestiCommon.ImportErrorNum & " - """ & v.Name & """", True)
+                                mLandadorApplication.Logger.WriteError(String.Format(Risorse.TestiCommon.ImportRow, r) & s & " - """ & v.Name & """", True)
                                 Continue For
                         End Select
                     End If
@@ -101,7 +103,8 @@ Friend Class frmImportS7
                     'dimensione
                     '-----------------------------------------------
                     If newDataType = ProtocolDataType.TYPE_STRING OrElse newDataType = ProtocolDataType.BIT_ARRAY OrElse newDataType = ProtocolDataType.BIT_ARRAY_LM OrElse newDataType = ProtocolDataType.BIT_ARRAY_LM_OLD _
-                        OrElse newDataType = ProtocolDataType.TYPE_ARRAY_OF_DEFINED_STRUCT OrElse newDataType = ProtocolDataType.TYPE_ARRAY OrElse newDataType = ProtocolDataType.TYPE_DATE_AND_TIME OrElse newDataType = ProtocolDataType.TYPE_STRUCT Then
+                        OrElse newDataType = ProtocolDataType.TYPE_ARRAY_OF_DEFINED_STRUCT OrElse newDataType = ProtocolDataType.TYPE_ARRAY OrElse newDataType = ProtocolDataType.TYPE_DATE_AND_TIME OrElse newDataType = ProtocolDataType.TYPE_STRUCT _
+                        OrElse st.StartsWith("TYPE_ARRAY_") Then
                         .Length = vr.StringSize
                     Else
                         .Length = 0

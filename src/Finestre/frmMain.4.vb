@@ -139,9 +139,9 @@ Namespace Finestre
 #Region " Import FUNCTIONS "
 
         Private Sub doImport(ByVal conn As Connessione, ByVal s As String)
-            ' Lines are split on CR+LF, which is what AppendLine writes in getExportStr. Blank
+            ' Lines are split on CR+LF or LF (AppendLine in getExportStr writes LF under Mono). Blank
             ' lines are dropped, so the row number i in log messages counts only non-empty lines.
-            Dim lines As String() = s.Split(New String() {ControlChars.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+            Dim lines As String() = s.Split(New String() {ControlChars.NewLine, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
             Dim risposta As frmMsgCopia.FormCopiaReturn = frmMsgCopia.FormCopiaReturn.Cancel
 
             ' A file that is empty or holds only the header returns here without logging anything.
@@ -266,7 +266,7 @@ Namespace Finestre
                 If intI < 0 Then
                     errorStr = String.Concat(TestiComuni.Indirizzo, " < 0")
                     Return False
-                ElseIf intI > 65536 Then
+                ElseIf intI > 65535 Then
                     errorStr = String.Concat(TestiComuni.Indirizzo, " > 65535")
                     Return False
                 End If
@@ -322,15 +322,15 @@ Namespace Finestre
                (datatype >= 34 AndAlso datatype <= 42) Then
                 If Integer.TryParse(cols(6).Trim(), intI) Then
                     If intI < 1 Then
-                        errorStr = String.Concat(TestiComuni.Indirizzo, " < 0")
+                        errorStr = String.Concat(TestiCommon.Lunghezza, " < 1")
                         Return False
                     ElseIf intI > 254 Then
-                        errorStr = String.Concat(TestiComuni.Indirizzo, " > ", 254)
+                        errorStr = String.Concat(TestiCommon.Lunghezza, " > ", 254)
                         Return False
                     End If
                     wvar.Length = intI
                 Else
-                    errorStr = String.Concat(TestiComuni.Indirizzo, TestiCommon.ImportErrorIntValue)
+                    errorStr = String.Concat(TestiCommon.Lunghezza, TestiCommon.ImportErrorIntValue)
                     Return False
                 End If
             End If

@@ -228,9 +228,9 @@ Partial Friend Class frmMain
 
   Private Sub grd_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles grdVariabili.AfterEdit, grdConnessioni.AfterEdit
     If CType(sender, C1FlexGrid) Is Me.grdVariabili Then
-      ' Editing the Status column writes a value to the device, not the configuration, so it does
-      ' not mark the project as modified.
-      If e.Col <> grdVariabiliCols.Status Then mLandadorApplication.Modificato = True
+      ' Editing the NuovoValore column writes a value to the device, not the configuration, so it
+      ' does not mark the project as modified.
+      If e.Col <> grdVariabiliCols.NuovoValore Then mLandadorApplication.Modificato = True
     Else
       mLandadorApplication.Modificato = True
     End If
@@ -347,8 +347,8 @@ Partial Friend Class frmMain
   End Sub
 
   Private Sub grdVariabili_GetUnboundValue(ByVal sender As Object, ByVal e As UnboundValueEventArgs) Handles grdVariabili.GetUnboundValue
-    If e.Col = grdVariabiliCols.Status AndAlso mLandadorApplication.DriverAvviato AndAlso mWriteDisabled Then
-      ' While writes are disabled, the Status cell shows the value kept in the cell's user data.
+    If e.Col = grdVariabiliCols.NuovoValore AndAlso mLandadorApplication.DriverAvviato AndAlso mWriteDisabled Then
+      ' While writes are disabled, the NuovoValore cell shows the value kept in the cell's user data.
       Dim udata As Object = Me.grdVariabili.GetUserData(e.Row, e.Col)
       If udata IsNot Nothing Then e.Value = CType(udata, InstantaneousValue).ValueToString
     End If
@@ -379,6 +379,7 @@ Partial Friend Class frmMain
   End Sub
 
 #Region "Timer"
+  Private q As Date
   Public Sub VariablesUpdate(ByVal nodoConnessione As NodoConnessione)
     'Non faccio la update se sto ridimensionando una colonna
     If mIsColumnResizing Then Exit Sub

@@ -102,6 +102,9 @@ Partial Friend Class frmMain
 
 #Region " Eventi Form "
     Private Sub frm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        ' Mono's Application.Exit raises Closing on this form again: that second call does nothing.
+        Static uscita As Boolean
+        If uscita Then Exit Sub
         ' Yes saves through the Save menu handler and then goes on closing. Cancel stops the close
         ' before any settings are written. No closes without saving.
         If mLandadorApplication.Modificato Then
@@ -135,6 +138,7 @@ Partial Friend Class frmMain
         Dim connclvars As Integer = 0
         With mLandadorApplication
             If connclvars = 0 AndAlso (Not mLandadorApplication.DriverAvviato) Then
+                uscita = True
                 Application.Exit()
             Else
                 ' A running driver is stopped through the Stop handler before closing goes on.
@@ -376,10 +380,6 @@ Partial Friend Class frmMain
 
         SetText()
 
-        ' This adds the unsaved-changes marker to the title.
-        If mLandadorApplication.Modificato Then
-            Me.Text &= "*"
-        End If
         msStrumentiInglese.Checked = (mLandadorApplication.Setting.Language = Languages.EN)
         msStrumentiItaliano.Checked = (mLandadorApplication.Setting.Language = Languages.IT)
 

@@ -236,5 +236,23 @@ Partial Friend Class frmMain
         Sottoscritta
         Description
     End Enum
+
+    ''' <summary>
+    ''' Column indexes of grdConnessioni that are read-only while the driver runs (Name,
+    ''' HostRemoto, PortaRemota).
+    ''' </summary>
+    Private Enum grdSubnodesCols
+        driver = 1
+        num = 2
+        contr = 3
+    End Enum
+
+    ''' <summary>
+    ''' Data types whose Value is a Date (S7 DTL and DATE_AND_TIME).
+    ''' </summary>
+    Private Enum TipoValore
+        Time = ProtocolDataType.TYPE_DTL
+        S7DateTime = ProtocolDataType.TYPE_DATE_AND_TIME
+    End Enum
 End Class
 End Namespace

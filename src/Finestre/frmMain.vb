@@ -30,7 +30,7 @@ Namespace Finestre
         ''' This list is a non-generic ArrayList, so items come back as Object and need a cast when
         ''' read.
         ''' </summary>
-        Private mAppunti As ArrayList
+        Private mAppunti As New ArrayList
         ''' <summary>
         ''' Starts at zero, like every Integer field, until the form's code changes it.
         ''' </summary>
@@ -145,9 +145,8 @@ Namespace Finestre
 #End Region
 
         'Importazione e esportazione delle variabili      
-        Private Const IMP_EXP_INTESTAZIONE = "Name;Type;DataBlock;Address;BitAddress;DataType;Length;RefreshTime;Active;Description"
         ''' <summary>
-        ''' The header above is hard-coded with ";" between its ten field names. This separator has
+        ''' The header IMP_EXP_INTESTAZIONE is hard-coded with ";" between its ten field names. This separator has
         ''' to stay the same character, or a header written or checked with it would no longer split
         ''' into the same ten columns as the data rows.
         ''' </summary>

@@ -134,9 +134,9 @@ Friend Class frmModbusMapping
                 Else ' Siamo nell'area dei bit
                     freeAddr = False
                     ' Any non-BOOL value, or any value outside a register area, counts as whole
-                    ' words, e.g. NumeroBytes 4 adds 2; it also clears freeAddr, so freeAddr stays
-                    ' True only when every dropped item is a register-area BOOL.
-                    lngWordCount += vp.NumeroBytes \ 2
+                    ' words, e.g. NumeroBytes 4 adds 2 and a byte or a coil 1; it also clears
+                    ' freeAddr, so freeAddr stays True only when every dropped item is a register-area BOOL.
+                    lngWordCount += Math.Max(1, (vp.NumeroBytes + 1) \ 2)
                     ' Gli array di byte partono dalla parole successiva.
                     If bitS > 0 Then
                         ' 07/01/2009 Gestiti orfani
@@ -181,9 +181,9 @@ Friend Class frmModbusMapping
                         ' Siamo nell'area dei bit
                         .Bit = -1
                         bitStartingAddress = 0
-                        ' Word-sized values advance by their word count, e.g. NumeroBytes 4 moves
-                        ' addr on by 2.
-                        addr += CType(vp.NumeroBytes \ 2, UShort)
+                        ' Values advance by their word count, e.g. NumeroBytes 4 moves addr on by 2,
+                        ' a byte or a coil by 1.
+                        addr += CType(Math.Max(1, (vp.NumeroBytes + 1) \ 2), UShort)
                     End If
                 End With
                 ModbusSlave.MemoryArea.Variables.Add(vm)
@@ -222,17 +222,17 @@ Friend Class frmModbusMapping
             Case ProtocolDataType.TYPE_BOOL : Return ModbusSlaveDataType.Bit
             Case ProtocolDataType.TYPE_BCD : Return ModbusSlaveDataType.WordInteger
             Case ProtocolDataType.TYPE_BYTE : Return ModbusSlaveDataType.WordInteger
-            Case ProtocolDataType.TYPE_INT : Return ModbusSlaveDataType.WordInteger
-            Case ProtocolDataType.TYPE_WORD : Return ModbusSlaveDataType.WordUnsignedInteger
+            Case ProtocolDataType.TYPE_INT, ProtocolDataType.TYPE_SINT, ProtocolDataType.TYPE_USINT : Return ModbusSlaveDataType.WordInteger
+            Case ProtocolDataType.TYPE_WORD, ProtocolDataType.TYPE_UINT : Return ModbusSlaveDataType.WordUnsignedInteger
             Case ProtocolDataType.TYPE_DINT : Return ModbusSlaveDataType.DWordInteger
-            Case ProtocolDataType.TYPE_DWORD : Return ModbusSlaveDataType.DWordUnsignedInteger
+            Case ProtocolDataType.TYPE_DWORD, ProtocolDataType.TYPE_UDINT : Return ModbusSlaveDataType.DWordUnsignedInteger
             Case ProtocolDataType.TYPE_REAL : Return ModbusSlaveDataType.DWordFloatingPoint
 
             Case ProtocolDataType.TYPE_ARRAY_BYTE : Return ModbusSlaveDataType.ArrayWordInteger
-            Case ProtocolDataType.TYPE_ARRAY_INT : Return ModbusSlaveDataType.ArrayWordInteger
-            Case ProtocolDataType.TYPE_ARRAY_WORD : Return ModbusSlaveDataType.ArrayWordUnsignedInteger
+            Case ProtocolDataType.TYPE_ARRAY_INT, ProtocolDataType.TYPE_ARRAY_SINT, ProtocolDataType.TYPE_ARRAY_USINT : Return ModbusSlaveDataType.ArrayWordInteger
+            Case ProtocolDataType.TYPE_ARRAY_WORD, ProtocolDataType.TYPE_ARRAY_UINT : Return ModbusSlaveDataType.ArrayWordUnsignedInteger
             Case ProtocolDataType.TYPE_ARRAY_DINT : Return ModbusSlaveDataType.ArrayDWordInteger
-            Case ProtocolDataType.TYPE_ARRAY_DWORD : Return ModbusSlaveDataType.ArrayDWordUnsignedInteger
+            Case ProtocolDataType.TYPE_ARRAY_DWORD, ProtocolDataType.TYPE_ARRAY_UDINT : Return ModbusSlaveDataType.ArrayDWordUnsignedInteger
             Case ProtocolDataType.TYPE_ARRAY_REAL : Return ModbusSlaveDataType.ArrayDWordFloatingPoint
         End Select
     End Function

@@ -32,6 +32,8 @@ Friend Class frmVariabili
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call.
+        ' Mono's OleDbCommand throws from its finalizer; the two unused commands need none.
+        GC.SuppressFinalize(OleDbCommand1) : GC.SuppressFinalize(OleDbCommand2)
         mLandadorApplication = ma
         mNodoConnessione = conn
         mConnessione = mNodoConnessione.Connessione
@@ -182,7 +184,7 @@ Friend Class frmVariabili
         If mNuova Then
             ' This fills in the defaults for a new variable.
             cancella()
-            cmbTipo.SelectedValue = Landador.Driver.ProtocolArea.DataBlock
+            cmbTipo.SelectedValue = CInt(Landador.Driver.ProtocolArea.DataBlock)
         Else
             toFrm()
         End If
@@ -367,7 +369,7 @@ Friend Class frmVariabili
         txtDescrizione.Text = String.Empty
         txtIndirizzo.Value = 0
         ' This must run before the next line, since changing the area reloads the data-type list.
-        cmbTipo.SelectedValue = Landador.Driver.ProtocolArea.DataBlock
+        cmbTipo.SelectedValue = CInt(Landador.Driver.ProtocolArea.DataBlock) ' Integer: Mono matches no item to the enum value
         ' This picks the third entry of the list loaded for the current area. An index past the
         ' end of the list throws.
         cmbTipoDati.SelectedIndex = 2

@@ -34,6 +34,8 @@ Friend Class frmVariabili200
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        ' Mono's OleDbCommand throws from its finalizer; the two unused commands need none.
+        GC.SuppressFinalize(OleDbCommand1) : GC.SuppressFinalize(OleDbCommand2)
         mLandadorApplication = ma
         mNodoConnessione = conn
         ' conn must not be Nothing.
@@ -169,7 +171,7 @@ Friend Class frmVariabili200
         If mNuova Then
             cancella()
             ' valori di default
-            cmbTipo.SelectedValue = ProtocolArea.DataBlock
+            cmbTipo.SelectedValue = CInt(ProtocolArea.DataBlock)
         Else
             toFrm()
         End If
@@ -327,7 +329,7 @@ Friend Class frmVariabili200
         txtNome.Text = String.Empty
         txtDescrizione.Text = String.Empty
         txtIndirizzo.Value = 0
-        cmbTipo.SelectedValue = ProtocolArea.DataBlock
+        cmbTipo.SelectedValue = CInt(ProtocolArea.DataBlock) ' Integer: Mono matches no item to the enum value
         cmbTipoDati.SelectedIndex = 2
         cmbBit.SelectedIndex = 0
         txtRefreshTime.Value = 1000
@@ -452,10 +454,10 @@ Friend Class frmVariabili200
         Dim var As Variabile = mVariabile.DeepClone()
         var.Name = mConnessione.GetUniqueVarName(var.Name)
         If var.IsBit Then
-            ' Bit points move to the next bit and wrap to bit 0 of the next address, e.g. 10.15
+            ' Bit points move to the next bit and wrap to bit 0 of the next address, e.g. 10.7
             ' becomes 11.0 and 10.3 becomes 10.4. Other points advance the address by the NumElem
             ' of their data type.
-            If var.Bit = 15 Then
+            If var.Bit = 7 Then
                 var.Bit = 0
                 var.Indirizzo += 1
             Else

@@ -146,7 +146,7 @@ Namespace Risorse
         End Function
 
         Public Function TipoDatiFindByIDTipoPLCIDTipoArea(ByVal tipoPLC As Integer, ByVal area As Integer) As DefinitionDS.TipoDatiRow()
-            Return DirectCast(mDefinition.TipoDati.Select("IDTipoPLC=" & tipoPLC & "AND IDArea=" & area), DefinitionDS.TipoDatiRow())
+            Return DirectCast(mDefinition.TipoDati.Select("IDTipoPLC=" & tipoPLC & " AND IDArea=" & area), DefinitionDS.TipoDatiRow())
         End Function
 
     End Class

@@ -1,0 +1,100 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Landador.Driver
+Imports Landador.Finestre
+
+''' <summary>
+''' The main window's jobs on a shown frmMain (run under xvfb-run): CSV export/import, paste and
+''' the loading of saved values. Private steps of the window are called by name.
+''' </summary>
+Public Class WindowsTests
+    Implements IDisposable
+
+    Private ReadOnly mForm As frmMain
+    Private ReadOnly mFile As String = Path.Combine(Path.GetTempPath(), "WindowsTests" & Guid.NewGuid().ToString("N") & ".S7val")
+
+    Public Sub New()
+        Dim app As LandadorApplication = modMain.LandadorApplication
+        app.Init(True, True)
+        ' The window starts on a new project whatever the saved settings say.
+        app.Setting.CaricaUltimaConf = False
+        app.Setting.Avviato = False
+        app.Setting.AvviaRidotto = False
+        mForm = New frmMain(app)
+        app.FormMain = mForm
+        app.Logger.LogControl = mForm.LogControl
+        mForm.Show()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        modMain.LandadorApplication.Modificato = False
+        mForm.Dispose()
+        If File.Exists(mFile) Then File.Delete(mFile)
+    End Sub
+
+    Private Function chiama(nome As String, ParamArray args() As Object) As Object
+        Return GetType(frmMain).GetMethod(nome, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(mForm, args)
+    End Function
+
+    Private Function connessione(nome As String, ParamArray vars() As Variabile) As Connessione
+        Dim c As New Connessione With {.Name = nome}
+        For Each v As Variabile In vars
+            c.Variabili.Add(v)
+        Next
+        mForm.AddConnessione(c)
+        mForm.TV.SelectedNode = mForm.GetNodoConnessione(c)
+        Return c
+    End Function
+
+    Private Shared Function intero(nome As String, indirizzo As Integer) As Variabile
+        Return New Variabile With {.Name = nome, .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = indirizzo,
+            .TipoDati = ProtocolDataType.TYPE_INT, .Bit = -1, .RefreshTime = 500, .Attivo = True, .Description = "d"}
+    End Function
+
+    <Fact>
+    Public Sub CsvExportReadsBackAndRejectsAnOutOfRangeRow()
+        Dim b As New Variabile With {.Name = "Marcia", .Tipo = ProtocolArea.Merker, .DataBlock = 1, .Indirizzo = 10,
+            .TipoDati = ProtocolDataType.TYPE_BOOL, .Bit = 3, .RefreshTime = 1000, .Attivo = False, .Description = "motore"}
+        Dim csv As String = CStr(chiama("getExportStr", connessione("PLC1", b, intero("Giri", 65535))))
+        Assert.StartsWith("Name;Type;DataBlock;Address;BitAddress;DataType;Length;RefreshTime;Active;Description" & Environment.NewLine, csv)
+
+        Dim dst As Connessione = connessione("PLC2")
+        chiama("doImport", dst, csv & "Troppo;DataBlock;1;65536;-1;TYPE_INT;1;1000;True;x" & vbCrLf)
+
+        Assert.Equal({"Marcia", "Giri"}, dst.Variabili.Select(Function(v) v.Name).ToArray())
+        Dim r As Variabile = dst.Variabili(0)
+        Assert.Equal({CInt(ProtocolArea.Merker), 10, 3, CInt(ProtocolDataType.TYPE_BOOL), 1000}, {r.Tipo, r.Indirizzo, r.Bit, r.TipoDati, r.RefreshTime})
+        Assert.False(r.Attivo)
+        Assert.Equal("motore", r.Description)
+        Assert.Equal(65535, dst.Variabili(1).Indirizzo)
+    End Sub
+
+    <Fact>
+    Public Sub CopiedRowsPasteUnderANewName()
+        Dim conn As Connessione = connessione("PLC1", intero("V1", 0))
+        mForm.TabControl.SelectedTab = mForm.tpVariabili
+        Application.DoEvents()
+        mForm.GridSelection(1)
+        mForm.ActiveControl = mForm.grdVariabili
+        mForm.msEditCopia.PerformClick()
+        mForm.msEditIncolla.PerformClick()
+
+        Assert.Equal({"V1", "V2"}, conn.Variabili.Select(Function(v) v.Name).ToArray())
+        Assert.NotSame(conn.Variabili(0), conn.Variabili(1))
+    End Sub
+
+    <Fact>
+    Public Sub SavedValuesLoadOnlyOnVariablesOfTheSameKind()
+        Dim conn As Connessione = connessione("PLC1", intero("A", 0), intero("B", 2))
+        Application.DoEvents()
+        chiama("salvaValori", mFile)
+        conn.Variabili(1).TipoDati = ProtocolDataType.TYPE_DINT
+        chiama("caricaValori", mFile)
+
+        Assert.Equal(mFile, conn.FileS7Val)
+        Assert.NotNull(mForm.grdVariabili.GetUserData(1, 3))
+        Assert.Null(mForm.grdVariabili.GetUserData(2, 3))
+    End Sub
+End Class
