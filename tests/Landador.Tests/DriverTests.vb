@@ -173,14 +173,7 @@ Public Class DriverTests
     ''' Starts stubs/S7Plc (built with the solution) on the port and waits until it listens.
     ''' </summary>
     Private Shared Function avviaPlc(port As Integer) As Process
-        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Dim exe As String = Path.Combine(dir.FullName, "S7Plc.exe")
-        While Not File.Exists(exe) AndAlso dir IsNot Nothing
-            Dim bin As String = Path.Combine(dir.FullName, "stubs", "S7Plc", "bin")
-            If Directory.Exists(bin) Then exe = Directory.GetFiles(bin, "S7Plc.exe", SearchOption.AllDirectories).OrderByDescending(Function(f) File.GetLastWriteTime(f)).FirstOrDefault()
-            dir = dir.Parent
-        End While
-        Assert.True(File.Exists(exe), "S7Plc.exe not built")
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "S7Plc.exe")
         Dim mono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
         Dim psi As New ProcessStartInfo(If(mono, "mono", exe), If(mono, """" & exe & """ ", "") & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Dim p As Process = Process.Start(psi)
