@@ -1,6 +1,6 @@
 Namespace RegularExpressions
 
-    ''' <summary>The input patterns of the text boxes (RegExTextBox2.RegExType / RegExMsgType).</summary>
+    ''' <summary>The kinds of input of the text boxes (RegExTextBox2.RegExType / RegExMsgType) and their messages.</summary>
     Public NotInheritable Class RegExp
 
         Public Enum Patterns
@@ -11,16 +11,6 @@ Namespace RegularExpressions
             NUMBER
             RealsAndIntegers
         End Enum
-
-        Public Shared Function GetPattern(p As Patterns) As String
-            Select Case p
-                Case Patterns.nome_task_driver : Return "^[A-Za-z0-9_\-]+$"
-                Case Patterns.ipaddress : Return "^((25[0-5]|2[0-4]\d|1?\d?\d)\.){3}(25[0-5]|2[0-4]\d|1?\d?\d)$"
-                Case Patterns.VAR_NAME, Patterns.Parameter : Return "^[A-Za-z0-9_\.\[\]]+$"
-                Case Patterns.NUMBER : Return "^[-+]?\d+([.,]\d+)?$"
-                Case Else : Return "^[-+]?(\d+([.,]\d*)?|[.,]\d+)([eE][-+]?\d+)?$"
-            End Select
-        End Function
 
         Public Shared Function GetMessage(p As Patterns) As String
             Select Case p
