@@ -28,8 +28,9 @@ Namespace Driver
         Overloads Sub Remove(ByVal item As Variabile)
             If Me.Contains(item) Then
                 If mConnessione.Parent IsNot Nothing Then LandadorApplicationOpc.RemoveTag(item, Quality.Good)
+                ' The item keeps its parent: a grid still bound to an area list may paint it
+                ' (NotazioneSiemens needs the parent's CPU type) before the list is rebuilt.
                 MyBase.Remove(item)
-                item.Parent = Nothing
             End If
         End Sub
     End Class

@@ -536,6 +536,7 @@ Friend Class frmConnessioni
         ' changes.
         If mModificato Then applica()
         mConnessione = mConnessioni.Item(index)
+        mNodoConnessione = mLandadorApplication.FormMain.GetNodoConnessione(mConnessione)
         toFrm()
         controlloPrecedente()
     End Sub

@@ -740,6 +740,7 @@ Namespace Finestre
 
             Dim n As New NodoConnessione(conn)
             TV.Nodes.Add(n)
+            n.UpdateSubNodes() ' the pasted connection's area nodes, and the grids
             n.Expand()
         End Sub
 

@@ -514,7 +514,7 @@ Friend Class frmVariabili
         Dim newVar As Landador.Driver.Variabile
         newVar = mVariabile.DeepClone()
         newVar.Name = mConnessione.GetUniqueVarName(newVar.Name)
-        If newVar.IsBit Then
+        If mVariabile.IsBit Then ' the clone has no parent yet, so IsBit is read on the source
             ' Bit copies move to the next bit. Bit 7 wraps to bit 0 of the next byte, so 10.7
             ' becomes 11.0 and 10.3 becomes 10.4.
             If newVar.Bit = 7 Then

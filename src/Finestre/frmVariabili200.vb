@@ -453,7 +453,7 @@ Friend Class frmVariabili200
         ' shown point.
         Dim var As Variabile = mVariabile.DeepClone()
         var.Name = mConnessione.GetUniqueVarName(var.Name)
-        If var.IsBit Then
+        If mVariabile.IsBit Then ' the clone has no parent yet, so IsBit is read on the source
             ' Bit points move to the next bit and wrap to bit 0 of the next address, e.g. 10.7
             ' becomes 11.0 and 10.3 becomes 10.4. Other points advance the address by the NumElem
             ' of their data type.

@@ -97,4 +97,20 @@ Public Class WindowsTests
         Assert.NotNull(mForm.grdVariabili.GetUserData(1, 3))
         Assert.Null(mForm.grdVariabili.GetUserData(2, 3))
     End Sub
+
+    <Fact>
+    Public Sub PastedConnectionShowsItsAreaAndABitDuplicateWrapsToTheNextByte()
+        Dim b As New Variabile With {.Name = "B", .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = 16,
+            .TipoDati = ProtocolDataType.TYPE_BOOL, .Bit = 7, .RefreshTime = 1000, .Attivo = True}
+        Dim conn As Connessione = connessione("PLC1", b)
+        Dim nodo As NodoConnessione = mForm.GetNodoConnessione(conn)
+        Assert.Equal(1, nodo.Nodes.Count)
+
+        Using f As New frmVariabili(modMain.LandadorApplication, nodo, b)
+            f.Show(mForm)
+            Application.DoEvents()
+            GetType(frmVariabili).GetMethod("btnDuplica_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Nothing, EventArgs.Empty})
+        End Using
+        Assert.Equal({17, 0}, {conn.Variabili(1).Indirizzo, conn.Variabili(1).Bit})
+    End Sub
 End Class
