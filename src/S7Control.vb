@@ -233,17 +233,16 @@ Public Class S7Control
     Private Sub grd_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grd.MouseMove
         If (mCheckingDrag) Then
             ' Dragging starts once X plus Y movement exceeds 5 pixels. For example, 3 right and 3
-            ' down gives 6. The flag is cleared afterwards, so MouseUp does not change the
-            ' selection.
+            ' down gives 6. The flag is cleared first (Mono's drag loop raises MouseMove again), so
+            ' no second drag starts and MouseUp does not change the selection.
             If (Math.Abs(mPtDown.X - e.X) + Math.Abs(mPtDown.Y - e.Y)) > 5 Then
                 Dim l As New List(Of Variabile)
 
                 For Each r As C1.Win.C1FlexGrid.Row In Me.grd.Rows.Selected
                     l.Add(DirectCast(r.DataSource, Variabile))
                 Next
-                Me.DoDragDrop(l, DragDropEffects.Move)
-
                 mCheckingDrag = False
+                Me.DoDragDrop(l, DragDropEffects.Move)
             End If
         End If
     End Sub
