@@ -34,6 +34,8 @@ Namespace C1.Win.C1FlexGrid
         Private mBs As BindingSource
         Private mSelezione As HashSet(Of Object)
         Private mSelCambiata As Boolean
+        Private mSenzaCella As Boolean
+        Private mTestoEdit As String
 
         Public Event AfterEdit As EventHandler(Of RowColEventArgs)
         Public Event BeforeMouseDown As EventHandler(Of BeforeMouseDownEventArgs)
@@ -240,6 +242,16 @@ Namespace C1.Win.C1FlexGrid
             Return If(v Is Nothing, -1, v.Index)
         End Function
 
+        ''' <summary>
+        ''' The column the user moved to is kept in mCol. A list refresh makes Mono's DataGridView drop
+        ''' the current cell and put it back on column 0: that move is not the user's and is skipped.
+        ''' </summary>
+        Protected Overrides Sub OnCurrentCellChanged(e As EventArgs)
+            MyBase.OnCurrentCellChanged(e)
+            If CurrentCell IsNot Nothing AndAlso Not mSenzaCella Then mCol = CurrentCell.ColumnIndex
+            mSenzaCella = CurrentCell Is Nothing
+        End Sub
+
         Protected Overrides Sub OnSelectionChanged(e As EventArgs)
             MyBase.OnSelectionChanged(e)
             Dim n As CellRange = Selection
@@ -288,9 +300,12 @@ Namespace C1.Win.C1FlexGrid
 
         Protected Overrides Sub OnCellValuePushed(e As DataGridViewCellValueEventArgs)
             MyBase.OnCellValuePushed(e)
-            If e.ColumnIndex >= mCols.Count OrElse Not mCols(e.ColumnIndex).IsUnbound Then Return
+            If e.ColumnIndex >= mCols.Count OrElse Not mCols(e.ColumnIndex).IsUnbound OrElse mTestoEdit IsNot Nothing Then Return
             mUnbound(Tuple.Create(Chiave(e.RowIndex + 1), e.ColumnIndex)) = e.Value
-            RaiseEvent SetUnboundValue(Me, New UnboundValueEventArgs(e.RowIndex + 1, e.ColumnIndex, e.Value))
+            ' SetUnboundValue follows once the grid is done with the key or click that ended the edit
+            ' (its handler may refresh the list, which Mono's DataGridView cannot take midway).
+            Dim a As New UnboundValueEventArgs(e.RowIndex + 1, e.ColumnIndex, e.Value)
+            BeginInvoke(New MethodInvoker(Sub() RaiseEvent SetUnboundValue(Me, a)))
         End Sub
 
         ''' <summary>Grid AllowEditing and column AllowEditing together make a column read-only.</summary>
@@ -334,11 +349,13 @@ Namespace C1.Win.C1FlexGrid
             If mBs IsNot Nothing Then
                 RemoveHandler mBs.ListChanged, AddressOf listaCambiata
                 RemoveHandler mBs.CurrencyManager.MetaDataChanged, AddressOf nuoviMetadati
+                RemoveHandler mBs.CurrencyManager.ItemChanged, AddressOf primaDelRicarico
             End If
             mBs = TryCast(DataSource, BindingSource)
             If mBs IsNot Nothing Then
                 AddHandler mBs.ListChanged, AddressOf listaCambiata
                 AddHandler mBs.CurrencyManager.MetaDataChanged, AddressOf nuoviMetadati
+                AddHandler mBs.CurrencyManager.ItemChanged, AddressOf primaDelRicarico
             End If
             MyBase.OnDataSourceChanged(e)
             listaCambiata(Me, New ListChangedEventArgs(ListChangedType.Reset, -1))
@@ -353,12 +370,21 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         ''' <summary>
+        ''' A refresh comes: Mono's DataGridView will rebuild the rows and end the edit, so the text being
+        ''' edited is kept (and not written) and edited again once the rows are back.
+        ''' </summary>
+        Private Sub primaDelRicarico(sender As Object, e As ItemChangedEventArgs)
+            If e.Index = -1 AndAlso IsCurrentCellInEditMode AndAlso EditingControl IsNot Nothing Then mTestoEdit = EditingControl.Text
+        End Sub
+
+        ''' <summary>
         ''' Runs after the DataGridView has taken the change. A refresh of the same list keeps the
         ''' selected rows, the unbound values and the user data; another list drops them.
         ''' </summary>
         Private Sub listaCambiata(sender As Object, e As ListChangedEventArgs)
             If e.ListChangedType <> ListChangedType.Reset AndAlso e.ListChangedType <> ListChangedType.PropertyDescriptorChanged Then Return
             adattaColonne()
+            If lista Is mLista AndAlso CurrentCell IsNot Nothing AndAlso CurrentCell.ColumnIndex <> colonnaVisibile(mCol) Then CurrentCell = MyBase.Rows(CurrentCell.RowIndex).Cells(colonnaVisibile(mCol))
             If lista IsNot mLista Then
                 mUnbound.Clear()
                 mUserData.Clear()
@@ -369,6 +395,12 @@ Namespace C1.Win.C1FlexGrid
                 For Each r As DataGridViewRow In MyBase.Rows
                     r.Selected = mSelezione.Contains(Chiave(r.Index + 1))
                 Next
+            End If
+            Dim testo As String = mTestoEdit
+            mTestoEdit = Nothing
+            If testo IsNot Nothing AndAlso lista Is mLista AndAlso CurrentCell IsNot Nothing AndAlso BeginEdit(False) Then
+                EditingControl.Text = testo
+                CType(EditingControl, TextBox).SelectionStart = testo.Length
             End If
         End Sub
 
@@ -487,6 +519,7 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
+            If mTestoEdit IsNot Nothing Then Return
             MyBase.OnCellEndEdit(e)
             RaiseEvent AfterEdit(Me, New RowColEventArgs(e.RowIndex + 1, e.ColumnIndex))
         End Sub
