@@ -113,4 +113,23 @@ Public Class WindowsTests
         End Using
         Assert.Equal({17, 0}, {conn.Variabili(1).Indirizzo, conn.Variabili(1).Bit})
     End Sub
+
+    <Fact>
+    Public Sub ValueTypedInTheNewValueColumnIsWrittenWhileRunning()
+        Dim v As Variabile = intero("Giri", 0)
+        connessione("PLC1", v)
+        mForm.msStrumentiSimulation.Checked = True
+        mForm.msStart.PerformClick()
+        Try
+            mForm.grdVariabili.SetData(1, 3, "55")
+            For i = 1 To 20
+                Application.DoEvents()
+                Threading.Thread.Sleep(10)
+            Next
+            Assert.Equal(CShort(55), v.Value)
+        Finally
+            mForm.msStop.PerformClick()
+            mForm.msStrumentiSimulation.Checked = False
+        End Try
+    End Sub
 End Class
