@@ -1,4 +1,3 @@
-Imports System.Collections.ObjectModel
 Imports System.Xml.Serialization
 
 Namespace Modbus
@@ -19,10 +18,6 @@ Namespace Modbus
         Private mRegisters() As UShort
         Private mBits() As Boolean
 
-        Public Sub New()
-            Variables.Parent = Me
-        End Sub
-
         Public Property Name As String
         Public Property AreaType As MemoryAreaType = MemoryAreaType.HoldingRegisters
         Public Property StartAddress As UShort = 1
@@ -41,7 +36,7 @@ Namespace Modbus
         End Property
 
         <ComponentModel.Browsable(False)>
-        Public ReadOnly Property Variables As New Variables
+        Public ReadOnly Property Variables As New Variables(Me)
 
         <XmlIgnore(), ComponentModel.Browsable(False)>
         Public Property Parent As ModbusSlave
@@ -139,14 +134,10 @@ Namespace Modbus
     ''' Aree di memoria di uno slave; Add imposta il Parent (anche in deserializzazione).
     ''' </summary>
     Public Class MemoryAreas
-        Inherits Collection(Of MemoryArea)
+        Inherits Elenco(Of MemoryArea)
 
-        <XmlIgnore(), ComponentModel.Browsable(False)>
-        Public Property Parent As ModbusSlave
-
-        Protected Overrides Sub InsertItem(index As Integer, item As MemoryArea)
-            MyBase.InsertItem(index, item)
-            item.Parent = Parent
+        Friend Sub New(slave As ModbusSlave)
+            MyBase.New(Sub(a, add) If add Then a.Parent = slave)
         End Sub
 
         Default Public Overloads ReadOnly Property Item(name As String) As MemoryArea

@@ -23,10 +23,6 @@ Namespace Modbus
 
         Public Event Log As EventHandler(Of LogEventArgs)
 
-        Public Sub New()
-            MemoryAreas.Parent = Me
-        End Sub
-
 #Region " Proprietà "
         Public Property Name As String
         Public Property Mode As ModbusSlaveMode = ModbusSlaveMode.Tcp
@@ -46,7 +42,7 @@ Namespace Modbus
         Public Property StopBits As StopBits = StopBits.One
 
         <ComponentModel.Browsable(False)>
-        Public ReadOnly Property MemoryAreas As New MemoryAreas
+        Public ReadOnly Property MemoryAreas As New MemoryAreas(Me)
 
         ''' <summary>
         ''' Numero di master TCP collegati.

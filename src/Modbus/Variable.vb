@@ -1,4 +1,3 @@
-Imports System.Collections.ObjectModel
 Imports System.Xml.Serialization
 
 Namespace Modbus
@@ -123,19 +122,10 @@ Namespace Modbus
     ''' Variabili di un'area di memoria; Add imposta il Parent (anche in deserializzazione).
     ''' </summary>
     Public Class Variables
-        Inherits Collection(Of Variable)
+        Inherits Elenco(Of Variable)
 
-        <XmlIgnore(), ComponentModel.Browsable(False)>
-        Public Property Parent As MemoryArea
-
-        Protected Overrides Sub InsertItem(index As Integer, item As Variable)
-            MyBase.InsertItem(index, item)
-            item.Parent = Parent
-        End Sub
-
-        Protected Overrides Sub RemoveItem(index As Integer)
-            Me(index).Parent = Nothing
-            MyBase.RemoveItem(index)
+        Friend Sub New(area As MemoryArea)
+            MyBase.New(Sub(v, add) v.Parent = If(add, area, Nothing))
         End Sub
 
         Public Overloads Function Contains(name As String) As Boolean
