@@ -30,9 +30,8 @@ Friend MustInherit Class LandadorApplicationOpc
     Private mVariableProjectName, mVariableUsedTags, mVariableLicenseTags As VarInternal
 
     ''' <summary>
-    ''' Registry of the tags: a positive Handle for each registered variable and its last quality.
+    ''' The last tag handle given: a registered variable holds a positive Handle.
     ''' </summary>
-    Private Shared ReadOnly msTags As New Dictionary(Of IVariable, Quality)
     Private Shared msUltimoHandle As Integer
 #End Region
 
@@ -309,24 +308,17 @@ Friend MustInherit Class LandadorApplicationOpc
     End Sub
 
     Public Shared Sub AddTag(ByVal item As IVariable, ByVal q As Quality)
-        SyncLock msTags
-            msUltimoHandle += 1
-            msTags(item) = q
-            setHandle(item, msUltimoHandle)
-        End SyncLock
+        setHandle(item, Interlocked.Increment(msUltimoHandle))
     End Sub
 
     Public Shared Sub RemoveTag(ByVal item As IVariable, ByVal q As Quality)
-        SyncLock msTags
-            msTags.Remove(item)
-            setHandle(item, 0)
-        End SyncLock
+        setHandle(item, 0)
     End Sub
 
+    ''' <summary>
+    ''' With the OPC server hidden nothing reads a tag's quality, so the update has nowhere to go.
+    ''' </summary>
     Public Shared Sub UpdateTag(ByVal item As IVariable, ByVal q As Quality)
-        SyncLock msTags
-            If msTags.ContainsKey(item) Then msTags(item) = q
-        End SyncLock
     End Sub
 
     Private Shared Sub setHandle(ByVal item As IVariable, ByVal handle As Integer)
