@@ -110,7 +110,7 @@ Public Class DatabaseTests
     Public Sub MappedValuesAreWrittenToTheirRowAndUpdated()
         Dim v As Variabile = Nothing
         Dim p = progetto("Tags", v)
-        p.connetti() ' past the licence check
+        p.Connessioni(0).Connetti() ' past the licence check
         Dim m As New DatabaseMap(v)
         Assert.Equal({"DB1", "Tags", "v1"}, m.Parameters.ToArray())
         m.Write(12)

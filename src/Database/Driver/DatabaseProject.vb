@@ -37,13 +37,6 @@ Namespace Database.Driver
                 modMain.LandadorApplication.Logger.WriteError("Database - The database option is not licensed: no value is written.", True)
                 Exit Sub
             End If
-            connetti()
-        End Sub
-
-        ''' <summary>
-        ''' Connects every connection; called once the licence check has passed.
-        ''' </summary>
-        Friend Sub connetti()
             For Each c In mConnessioni
                 c.Connetti()
             Next
