@@ -4,12 +4,7 @@ Namespace S7Project.DataSet
     ''' Variables read from an S7 source or project, one row a variable, as frmImportS7 shows and
     ''' imports them.
     ''' </summary>
-    Public Class VariablesDS
-        Inherits System.Data.DataSet
-
-        Public Sub New()
-            Tables.Add(New VariablesDataTable())
-        End Sub
+    Public NotInheritable Class VariablesDS
 
         Public Class VariablesDataTable
             Inherits DataTable
@@ -33,12 +28,6 @@ Namespace S7Project.DataSet
                 Rows.Add(r)
                 Return r
             End Function
-
-            Default Public ReadOnly Property Item(index As Integer) As VariablesRow
-                Get
-                    Return DirectCast(Rows(index), VariablesRow)
-                End Get
-            End Property
 
             Protected Overrides Function NewRowFromBuilder(builder As DataRowBuilder) As DataRow
                 Return New VariablesRow(builder)
