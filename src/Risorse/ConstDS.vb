@@ -24,11 +24,9 @@ Namespace Risorse
         End Property
 
         Public Class BaudrateDataTable
-            Inherits DataTable
+            Inherits ConstLocDS.ID_NomeTable
             Public Sub New()
                 MyBase.New("Baudrate")
-                PrimaryKey = New DataColumn() {DefinitionDS.AddColumn(Me, "ID", GetType(Integer))}
-                DefinitionDS.AddColumn(Me, "Nome", GetType(String))
             End Sub
         End Class
 

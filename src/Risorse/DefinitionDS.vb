@@ -25,11 +25,6 @@ Namespace Risorse
                           New DataColumn() {tableSubCodes.MainCodeColumn, tableSubCodes.ProtocolColumn})
         End Sub
 
-        Public ReadOnly Property ElencoTipoPLC As ElencoTipoPLCDataTable
-            Get
-                Return tableElencoTipoPLC
-            End Get
-        End Property
         Public ReadOnly Property ElencoArea As ElencoAreaDataTable
             Get
                 Return tableElencoArea
