@@ -55,6 +55,16 @@ Namespace Extensions
         <Extension()> Public Sub SetValue(n As NumericUpDown, value As Decimal)
             n.Value = Math.Max(n.Minimum, Math.Min(n.Maximum, value))
         End Sub
+        ''' <summary>Sets the range and adds it to the control's tooltip.</summary>
+        <Extension()> Public Sub AddMinMaxToToolTip(nud As NumericUpDown, tt As ToolTip, min As Decimal, max As Decimal)
+            nud.Minimum = min
+            nud.Maximum = max
+            Dim testo As String = tt.GetToolTip(nud)
+            tt.SetToolTip(nud, If(testo = "", "", testo & vbCrLf) & String.Format("Min: {0} - Max: {1}", min, max))
+        End Sub
+        <Extension()> Public Function IntegerValue(nud As NumericUpDown) As Integer
+            Return CInt(nud.Value)
+        End Function
     End Module
 
 End Namespace
