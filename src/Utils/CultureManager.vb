@@ -13,7 +13,6 @@ Namespace Utils
 
         Private Shared ReadOnly mManagers As New List(Of CultureManager)
         Private Shared ReadOnly mProprieta() As String = {"Text", "ToolTipText", "HeaderText"}
-        Private mManagedControl As Control
 
         Public ReadOnly Property ExcludeProperties As New List(Of String)
 
@@ -25,13 +24,6 @@ Namespace Utils
         End Sub
 
         Public Property ManagedControl As Control
-            Get
-                Return mManagedControl
-            End Get
-            Set(value As Control)
-                mManagedControl = value
-            End Set
-        End Property
 
         Public Shared Property ApplicationUICulture As CultureInfo
             Get
@@ -42,14 +34,14 @@ Namespace Utils
                 CultureInfo.DefaultThreadCurrentUICulture = value
                 SyncLock mManagers
                     For Each m As CultureManager In mManagers
-                        If m.mManagedControl IsNot Nothing Then m.applica(value)
+                        If m.ManagedControl IsNot Nothing Then m.applica(value)
                     Next
                 End SyncLock
             End Set
         End Property
 
         Private Sub applica(culture As CultureInfo)
-            Dim tipo As Type = mManagedControl.GetType()
+            Dim tipo As Type = ManagedControl.GetType()
             Dim rm As New ComponentResourceManager(tipo)
             Const flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
             For Each voce As DictionaryEntry In rm.GetResourceSet(CultureInfo.InvariantCulture, True, True)
@@ -59,11 +51,11 @@ Namespace Utils
                 Dim prop As String = chiave.Substring(punto + 1)
                 If Not mProprieta.Contains(prop) OrElse ExcludeProperties.Contains(prop) Then Continue For
                 Dim nome As String = chiave.Substring(0, punto)
-                Dim oggetto As Object = mManagedControl
+                Dim oggetto As Object = ManagedControl
                 If nome <> "$this" Then
                     ' WithEvents fields are compiled as a property over the field "_name".
                     Dim f As FieldInfo = If(tipo.GetField(nome, flags), tipo.GetField("_" & nome, flags))
-                    oggetto = If(f Is Nothing, Nothing, f.GetValue(mManagedControl))
+                    oggetto = If(f Is Nothing, Nothing, f.GetValue(ManagedControl))
                 End If
                 Dim p As PropertyInfo = If(oggetto Is Nothing, Nothing, oggetto.GetType().GetProperty(prop, GetType(String)))
                 If p IsNot Nothing AndAlso p.CanWrite Then p.SetValue(oggetto, rm.GetString(chiave, culture), Nothing)
