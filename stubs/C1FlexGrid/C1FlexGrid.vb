@@ -123,10 +123,7 @@ Namespace C1.Win.C1FlexGrid
             End Get
         End Property
 
-        Public Property ColumnInfo As String
-            Get
-                Return String.Join("|", mCols.Lista.Select(Function(c) String.Join(";", c.Name, c.Caption, c.C.DataPropertyName, c.Width, c.Visible)))
-            End Get
+        Public WriteOnly Property ColumnInfo As String
             Set(value As String)
                 Columns.Clear()
                 mCols.Lista.Clear()
@@ -144,16 +141,13 @@ Namespace C1.Win.C1FlexGrid
             End Set
         End Property
 
-        Public Property StyleInfo As String
-            Get
-                Return String.Join("|", mStyles.Stili.Select(Function(kv) kv.Key & ":BackColor=" & ColorTranslator.ToHtml(kv.Value.BackColor)))
-            End Get
+        Public WriteOnly Property StyleInfo As String
             Set(value As String)
                 For Each s As String In If(value, "").Split("|"c)
                     Dim i As Integer = s.IndexOf(":"c)
                     If i < 0 Then Continue For
                     Dim nome As String = s.Substring(0, i).Trim()
-                    Dim st As CellStyle = If(mStyles(nome), mStyles.Add(nome, mStyles.Normal))
+                    Dim st As CellStyle = If(mStyles(nome), mStyles.Add(nome, mStyles("Normal")))
                     For Each kv As String In s.Substring(i + 1).Split(";"c)
                         Dim p() As String = kv.Split("="c)
                         If p.Length = 2 AndAlso p(0).Trim().Equals("BackColor", StringComparison.OrdinalIgnoreCase) Then st.BackColor = ColorTranslator.FromHtml(p(1).Trim())
@@ -469,7 +463,7 @@ Namespace C1.Win.C1FlexGrid
             Dim c As Integer = suBordoColonna(e.X, e.Y)
             If c >= 0 AndAlso e.Button = MouseButtons.Left Then
                 mResizing = True
-                RaiseEvent BeforeResizeColumn(Me, New RowColEventArgs(0, c))
+                RaiseEvent BeforeResizeColumn(Me, New RowColEventArgs(c))
             End If
             mClick = True
             Dim h As DataGridView.HitTestInfo = MyBase.HitTest(e.X, e.Y)
@@ -496,7 +490,7 @@ Namespace C1.Win.C1FlexGrid
             mClick = False
             If mResizing Then
                 mResizing = False
-                RaiseEvent AfterResizeColumn(Me, New RowColEventArgs(0, Col))
+                RaiseEvent AfterResizeColumn(Me, New RowColEventArgs(Col))
             End If
         End Sub
 
@@ -521,7 +515,7 @@ Namespace C1.Win.C1FlexGrid
         Protected Overrides Sub OnCellEndEdit(e As DataGridViewCellEventArgs)
             If mTestoEdit IsNot Nothing Then Return
             MyBase.OnCellEndEdit(e)
-            RaiseEvent AfterEdit(Me, New RowColEventArgs(e.RowIndex + 1, e.ColumnIndex))
+            RaiseEvent AfterEdit(Me, New RowColEventArgs(e.ColumnIndex))
         End Sub
 
         ''' <summary>

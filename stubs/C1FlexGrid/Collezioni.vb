@@ -39,12 +39,6 @@ Namespace C1.Win.C1FlexGrid
             End Get
         End Property
 
-        Public ReadOnly Property Normal As CellStyle
-            Get
-                Return Stili("Normal")
-            End Get
-        End Property
-
         Public ReadOnly Property EmptyArea As CellStyle
             Get
                 Return Stili("EmptyArea")

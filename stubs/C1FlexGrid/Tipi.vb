@@ -14,11 +14,9 @@ Namespace C1.Win.C1FlexGrid
         OwnerDraw
     End Enum
     Public Enum DropModeEnum
-        None
         Manual
     End Enum
     Public Enum FocusRectEnum
-        Light
         Solid
     End Enum
     Public Enum ImageAlignEnum
@@ -26,21 +24,17 @@ Namespace C1.Win.C1FlexGrid
         CenterCenter
     End Enum
     Public Enum KeyActionEnum
-        MoveDown
         None
         MoveAcrossOut
     End Enum
     Public Enum SelectionModeEnum
-        [Default]
         RowRange
         ListBox
     End Enum
     Public Enum TreeStyleFlags
-        None
         Lines
     End Enum
     Public Enum VisualStyle
-        Custom
         Office2010Blue
     End Enum
     Public Enum SortFlags
@@ -89,10 +83,8 @@ Namespace C1.Win.C1FlexGrid
 
     Public Class RowColEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Row As Integer
         Public ReadOnly Property Col As Integer
-        Public Sub New(r As Integer, c As Integer)
-            Row = r
+        Public Sub New(c As Integer)
             Col = c
         End Sub
     End Class
