@@ -171,7 +171,7 @@ Friend Module Base32
         ' caratteri)
         If (SeparatoreLen + 1) Mod 5 = 0 Then
             ' Calcola la lunghezza in caso di validita'
-            lunghezzaSenzaSeparatori = ((SeparatoreLen + 1) \ 5) * 4
+            lunghezzaSenzaSeparatori = (SeparatoreLen + 1) \ 5 * 4
 
             ' Elimina il separatore e verifica della lunghezza della stringa
             stringaSenzaSeparatori = String.Join(String.Empty, str.Split("-"c))

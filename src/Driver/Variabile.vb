@@ -458,7 +458,7 @@ Public Class Variabile
                 tmpMillisecond = tmpMillisecond \ 10 ' divide per 10 perchèrappresenta in decine di millisecondi
                 If tmpMillisecond < 0 OrElse tmpMillisecond > 999 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
 
-                ' A field that no real date can hold, such as month 13, makes this DateTime
+                ' A day that its month does not hold, such as 31 February, makes this DateTime
                 ' constructor throw.
                 obj = New DateTime(tmpYear, tmpMonth, tmpDay, tmpHour, tmpMinute, tmpSecond, tmpMillisecond)
 

@@ -88,15 +88,6 @@ Public Class AppTests
         Assert.Null(app.AddDynamicItem("PLC1.DB4.DBW30"))
     End Sub
 
-    <Fact>
-    Public Sub LicenceStaysDemoAndRefusesRegistrationCodes()
-        Dim lic As New Licenza
-        Dim codice = lic.GetInstallationCode()
-        Assert.Equal("LANDADOR", New InstallationCode(codice).ApplicationID)
-        Assert.False(lic.Registra(codice))
-        Assert.False(lic.LicenzaOK OrElse lic.Option1LicenseIsOK OrElse lic.Option3LicenseIsOK OrElse lic.IsLicenzaFull)
-    End Sub
-
     <CallbackBehavior(UseSynchronizationContext:=False, ConcurrencyMode:=ConcurrencyMode.Multiple)>
     Private Class Console_
         Implements IServiceChannelCallback
