@@ -14,6 +14,8 @@ Namespace McLog
             lv.Columns.Add("Type", 80)
             lv.Columns.Add("Message", 800)
             Controls.Add(lv)
+            ' The handle binds the control to this thread, so lines from other threads are invoked on it even before the Log tab is shown.
+            CreateHandle()
         End Sub
 
         Public Property ColumnsWidth As List(Of Integer) Implements ILogControl.ColumnsWidth
