@@ -95,6 +95,7 @@ Partial Friend Class frmMain
 
     Private Sub scriviValori(ByVal righeSelezionate As Boolean)
         ' scrive i valori letti
+        mWriteDisabled = True
         For i As Integer = 1 To Me.grdVariabili.Rows.Count - 1
             ' With righeSelezionate, only rows whose column 0 cell is selected are written.
             If Not righeSelezionate OrElse Me.grdVariabili.IsCellSelected(i, 0) Then
@@ -103,7 +104,8 @@ Partial Friend Class frmMain
                 If nuoviValori IsNot Nothing Then
                     Dim letturaIst As InstantaneousValue = CType(nuoviValori, InstantaneousValue)
                     Try
-                        Dim valore = _var.ByteToValore(letturaIst.ValueToByte)
+                        ' A saved BOOL is one byte, 0 or 1, whatever its bit.
+                        Dim valore = If(_var.TipoDati = ProtocolDataType.TYPE_BOOL, BitConverter.ToBoolean(letturaIst.ValueToByte, 0), _var.ByteToValore(letturaIst.ValueToByte))
                         _var.WriteValue(valore)
 
                     Catch ex As Exception
@@ -126,6 +128,7 @@ Partial Friend Class frmMain
         Me.cancellaValori()
     End Sub
     Private Sub cancellaValori()
+        mWriteDisabled = True
         For i As Integer = 1 To Me.grdVariabili.Rows.Count - 1
             Me.grdVariabili.SetUserData(i, grdVariabiliCols.NuovoValore, Nothing)
             Me.grdVariabili.SetData(i, grdVariabiliCols.NuovoValore, String.Empty)
@@ -140,7 +143,9 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub updateSalvataggioValori(ByVal resetWriteDisabled As Boolean)
-
+        Dim nodo = getSelectedNodeConnessione()
+        Me.lblFileValoriAttuale.Text = If(nodo Is Nothing, String.Empty, nodo.Connessione.FileS7Val)
+        If resetWriteDisabled Then mWriteDisabled = False
     End Sub
 
 #End Region

@@ -132,4 +132,30 @@ Public Class WindowsTests
             mForm.msStrumentiSimulation.Checked = False
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SavedValuesWriteBackAsSavedAndClearingWritesNothing()
+        Dim t As New Variabile With {.Name = "Testo", .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = 0,
+            .TipoDati = ProtocolDataType.TYPE_STRING, .Length = 8, .Bit = -1, .RefreshTime = 500, .Attivo = True}
+        Dim b As New Variabile With {.Name = "Bit1", .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = 10,
+            .TipoDati = ProtocolDataType.TYPE_BOOL, .Bit = 1, .RefreshTime = 500, .Attivo = True}
+        connessione("PLC1", t, b)
+        mForm.msStrumentiSimulation.Checked = True
+        mForm.msStart.PerformClick()
+        Try
+            t.WriteValue("abc")
+            b.WriteValue(True)
+            chiama("salvaValori", mFile)
+            t.WriteValue("x")
+            b.WriteValue(False)
+            chiama("caricaValori", mFile)
+            chiama("scriviValori", False)
+            Assert.Equal({"abc", "True"}, {t.ValoreToString, b.ValoreToString})
+            chiama("cancellaValori")
+            Assert.Equal("abc", t.ValoreToString)
+        Finally
+            mForm.msStop.PerformClick()
+            mForm.msStrumentiSimulation.Checked = False
+        End Try
+    End Sub
 End Class
