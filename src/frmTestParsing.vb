@@ -12,7 +12,7 @@ Friend Class frmTestParsing
         Dim ris As Variabile
         Dim error_message As String
         Dim result As String = String.Empty
-        separators = New String() {ControlChars.CrLf}
+        separators = New String() {ControlChars.CrLf, ControlChars.Lf}
         ' StringSplitOptions.None keeps empty lines, so a trailing CrLf gives an empty entry that
         ' is passed to the parser as well.
         chunks = txtStringa.Text.Split(separators, StringSplitOptions.None)

@@ -152,7 +152,7 @@ Namespace Database
                 Dim nome = CStr(e.ChangedItem.Value)
                 Dim fratelli = If(n.Parent Is Nothing, TV.Nodes, n.Parent.Nodes)
                 If String.IsNullOrWhiteSpace(nome) OrElse fratelli.Cast(Of TreeNode).Any(Function(x) x IsNot n AndAlso x.Text = nome) Then
-                    e.ChangedItem.PropertyDescriptor.SetValue(n.Tag, e.OldValue)
+                    e.ChangedItem.PropertyDescriptor.SetValue(n.Tag, n.Text)
                     PG.Refresh()
                     MessageBox.Show(Me, Testo("The name is empty or already used.", "Il nome è vuoto o già usato."), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub

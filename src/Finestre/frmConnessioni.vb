@@ -307,19 +307,11 @@ Friend Class frmConnessioni
             txtRemotePort.Value = .PortaRemota
             txtRack.SetValue(.Rack)
             txtSlot.SetValue(.Slot)
-            txtLocalTSAPlo.SetValue(.LocalTSAP.LoByte)
-            txtLocalTSAPhi.SetValue(.LocalTSAP.HiByte)
-            txtRemoteTSAPlo.SetValue(.RemoteTSAP.LoByte)
-            txtRemoteTSAPhi.SetValue(.RemoteTSAP.HiByte)
 
             txtRemoteHost2.Text = .HostRemoto2
             txtRemotePort2.Value = .PortaRemota2
             txtRack2.SetValue(.Rack2)
             txtSlot2.SetValue(.Slot2)
-            txtLocalTSAP2lo.SetValue(.LocalTSAP2.LoByte)
-            txtLocalTSAP2hi.SetValue(.LocalTSAP2.HiByte)
-            txtRemoteTSAP2lo.SetValue(.RemoteTSAP2.LoByte)
-            txtRemoteTSAP2hi.SetValue(.RemoteTSAP2.HiByte)
 
             txtDelay.Value = .Delay
             txtTimeout.SetValue(.Timeout)
@@ -328,6 +320,16 @@ Friend Class frmConnessioni
             chkEnableRefreshTime.Checked = .EnableRefreshTime
 
             txtRefreshTime.SetValue(.RefreshTime)
+
+            ' Last: a change to the fields above runs updateTSAP, which rewrites the TSAP fields.
+            txtLocalTSAPlo.SetValue(.LocalTSAP.LoByte)
+            txtLocalTSAPhi.SetValue(.LocalTSAP.HiByte)
+            txtRemoteTSAPlo.SetValue(.RemoteTSAP.LoByte)
+            txtRemoteTSAPhi.SetValue(.RemoteTSAP.HiByte)
+            txtLocalTSAP2lo.SetValue(.LocalTSAP2.LoByte)
+            txtLocalTSAP2hi.SetValue(.LocalTSAP2.HiByte)
+            txtRemoteTSAP2lo.SetValue(.RemoteTSAP2.LoByte)
+            txtRemoteTSAP2hi.SetValue(.RemoteTSAP2.HiByte)
         End With
         modifica(False)
         selectText(Me.ActiveControl)

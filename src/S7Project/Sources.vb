@@ -75,7 +75,8 @@ Namespace S7Project
                 Try
                     Dim header As Match = BlockHeader.Match(text)
                     If header.Success Then
-                        blockNumber = If(header.Groups(1).Success, CInt(header.Groups(1).Value), 0)
+                        If Not header.Groups(1).Success Then Throw New FormatException("no DB number")
+                        blockNumber = CInt(header.Groups(1).Value)
                         inDeclaration = False
                         structs.Clear()
                         layout = New Layout()

@@ -40,4 +40,10 @@ Public Class S7ProjectTests
         Assert.Contains("line 3", ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub SourceWithBlockNamedBySymbolOnlyThrowsNamingTheLine()
+        Dim ex = Assert.Throws(Of FormatException)(Function() parse("DATA_BLOCK ""Ricetta""" & vbLf & "STRUCT" & vbLf & " x : Int;" & vbLf & "END_STRUCT;"))
+        Assert.Contains("line 1", ex.Message)
+    End Sub
+
 End Class
