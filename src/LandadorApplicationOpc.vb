@@ -363,11 +363,17 @@ Friend MustInherit Class LandadorApplicationOpc
     ''' channel never reports its own close.
     ''' </summary>
     Private Sub aiClient(ByVal chiamata As Action(Of IServiceChannelCallback))
-        For Each sc As ServiceChannel In ServiceChannel.ServiceChannels.ToArray()
+        Dim canali As ServiceChannel()
+        SyncLock ServiceChannel.ServiceChannels
+            canali = ServiceChannel.ServiceChannels.ToArray()
+        End SyncLock
+        For Each sc As ServiceChannel In canali
             Try
                 chiamata(sc.Callback)
             Catch ex As Exception
-                ServiceChannel.ServiceChannels.Remove(sc)
+                SyncLock ServiceChannel.ServiceChannels
+                    ServiceChannel.ServiceChannels.Remove(sc)
+                End SyncLock
             End Try
         Next
     End Sub

@@ -28,7 +28,8 @@ Namespace Communication
         Private WithEvents mContextChannel As IContextChannel
         ''' <summary>
         ''' Shared by all sessions and holds every connected channel. Entries are added in Connect
-        ''' and removed in privateDisconnect. Service stop waits for this list to be empty.
+        ''' and removed in privateDisconnect, under a lock on the list. Service stop waits for this
+        ''' list to be empty.
         ''' </summary>
         Private Shared ReadOnly msServiceChannels As New List(Of ServiceChannel)
 #End Region
@@ -60,7 +61,9 @@ Namespace Communication
             ' Assigning this WithEvents field hooks the Closed and Faulted handlers, so a dropped
             ' client is removed from the list even if it never calls Disconnect.
             mContextChannel = OperationContext.Current.Channel
-            msServiceChannels.Add(Me)
+            SyncLock msServiceChannels
+                msServiceChannels.Add(Me)
+            End SyncLock
             LandadorApplication.ServiceLogger.WriteInfo(Risorse.TestiCommon.ConnectEnd.FormatWith(mContextChannel.SessionId), True)
         End Sub
         Public Sub Disconnect() Implements IServiceChannel.Disconnect
@@ -134,7 +137,9 @@ Namespace Communication
             ' Clearing the WithEvents field also unhooks Closed, so a later close does not run
             ' this cleanup a second time.
             mContextChannel = Nothing
-            msServiceChannels.Remove(Me)
+            SyncLock msServiceChannels
+                msServiceChannels.Remove(Me)
+            End SyncLock
             mCallback = Nothing
         End Sub
         Private Sub mContextChannel_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles mContextChannel.Closed

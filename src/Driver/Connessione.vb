@@ -158,7 +158,7 @@ Namespace Driver
             ' is the delegate behind VarChanged.
             If mTarget Is Nothing Then
                 RaiseEvent VarChanged(Me, EventArg)
-            Else
+            ElseIf VarChangedEvent IsNot Nothing Then
                 mTarget.BeginInvoke(VarChangedEvent, New Object() {Me, EventArg})
             End If
         End Sub
@@ -1236,7 +1236,8 @@ Namespace Driver
                                     'Modificato 02/04/2014 limite esteso a Long
                                     Dim value2 As Long
                                     value2 = BitConverter.ToInt64(bytesValue, 0)
-                                    If sendData OrElse value2 <> CLng(lista(varCounter).Value) Then
+                                    changed = value2 <> CLng(lista(varCounter).Value)
+                                    If sendData OrElse changed Then
                                         lista(varCounter).Value = value2
                                         lista(varCounter).Status = StatoEnum.Connesso
                                     Else
@@ -1477,8 +1478,8 @@ Namespace Driver
 
 
         ''' <summary>
-        ''' Always returns True, and connectedCallback relies on that to send the connection
-        ''' request. With no variables it logs, disconnects and marks the connection Errore.
+        ''' With no variables it logs, disconnects, marks the connection Errore and returns False, so
+        ''' connectedCallback sends no connection request; otherwise it returns True.
         ''' </summary>
         Private Function initPolling() As Boolean
             mVariabileCorrente = 0
@@ -1489,6 +1490,7 @@ Namespace Driver
                 Logger.WriteError(testoLog(Risorse.TestiCommon.InitPolling2.FormatWith("")), True)
                 Disconnetti()
                 Status = StatoEnum.Errore
+                Return False
             End If
             ' Polling ticks are one-shot; see tmrPolling_Elapsed.
             tmrPolling.AutoReset = False
@@ -1965,6 +1967,7 @@ Namespace Driver
 
                     Dim tcpParameters As New Landador.DriverIO.TCPParameters(hostRemotoCorrente, portaRemotaCorrente)
 
+                    If mChannelPh IsNot Nothing Then mChannelPh.Disconnect()
                     mChannelPh = New Landador.DriverIO.ChannelTCP(tcpParameters)
                     mChannelPh.SetTimeout(mTimeout)
                     mTPKT = New TPKT(mChannelPh)

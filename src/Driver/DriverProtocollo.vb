@@ -199,14 +199,15 @@ Module DriverProtocollo
         ' whole string.
         If s.Length > 0 Then Throw New System.Exception(Errore) 'La conversione è andata male
 
-        Dim ms As Integer
+        Dim ms As Long
         ' One day is 86400000 ms, so 24 days is 2073600000. Example: "T#1h30m" gives 5400000.
-        ms = iMS_Days * 1000 * 60 * 60 * 24 + iMS_Hours * 1000 * 60 * 60 + iMS_Minutes * 1000 * 60 + iMS_Seconds * 1000 + iMS_Milliseconds
+        ms = iMS_Days * 1000L * 60 * 60 * 24 + iMS_Hours * 1000L * 60 * 60 + iMS_Minutes * 1000 * 60 + iMS_Seconds * 1000 + iMS_Milliseconds
+        If ms > Integer.MaxValue Then Throw New System.Exception(Errore)
 
         If bIsNeg = True Then
             ms = -ms
         End If
-        Return ms
+        Return CInt(ms)
     End Function
 
     ''' <summary> Converte una valore in ns in una stringa LTIME per S7 </summary>
@@ -638,13 +639,14 @@ Module DriverProtocollo
                         s = s.Substring(i + 3)
                         ' The "X" of "DBX" marks a bit access, and stripping it leaves "byte.bit"
                         ' for the bit branch below.
-                        If s(0) = "X"c Then s = s.Substring(1)
+                        If s.Length > 0 AndAlso s(0) = "X"c Then s = s.Substring(1)
                     Else
                         Return False
                     End If
                 End If
             End If
 
+            If s.Length = 0 Then Return False
             If s(0) = "B"c OrElse s(0) = "W"c OrElse s(0) = "D"c Then
                 If s(0) = "B"c Then
                     datatype = ProtocolDataType.TYPE_BYTE

@@ -29,11 +29,11 @@ Friend Class PDU_Data
             res.DataKinds = bytes(1)
             res.Length = Converter.Bytes_To_UShort(bytes(3), bytes(2))
 
-            ' For bit addresses Length counts bits, so integer division turns it into bytes: 16
-            ' gives 2, and 12 gives 1.
+            ' For bit addresses Length counts bits, rounded up to whole bytes: 16 gives 2, and 1
+            ' (a single bit) gives 1.
             Dim byteLen As Integer = res.Length
             If isBitAddress Then
-                byteLen \= 8
+                byteLen = (byteLen + 7) \ 8
             End If
             ' The payload must match the declared size exactly, or the whole item is rejected.
             If byteLen = bytes.Length - 4 Then

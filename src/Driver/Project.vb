@@ -230,7 +230,8 @@ Public Class Project
                 mappingItem.Map1 = New Landador.Mapping.S7Map(varS7)
 
                 Dim varMBSlave = getModbusSlaveVar(mappingItem.ParametersMap2)
-                If varMBSlave Is Nothing Then
+                ' A second mapping to the same Modbus variable is dropped: the first one wins.
+                If varMBSlave Is Nothing OrElse mDictionaryVars.ContainsKey(varMBSlave) Then
                     mappingToDelete.Add(mappingItem)
                 Else
                     mappingItem.Map2 = New ModbusSlaveMap(varMBSlave)

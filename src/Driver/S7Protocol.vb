@@ -267,8 +267,12 @@ Namespace Driver
                 End If
                 .RW_AreaCode = dataType
                 ' startAddess is a byte offset. Multiplying by 8 gives the field's bit address, so
-                ' byte 10 becomes 80.
-                .RW_StartAddress = startAddess * 8
+                ' byte 10 becomes 80. Counters and timers are addressed by number, as in WriteBytes.
+                If dataType = ProtocolArea.Counter OrElse dataType = ProtocolArea.Timer Then
+                    .RW_StartAddress = startAddess
+                Else
+                    .RW_StartAddress = startAddess * 8
+                End If
             End With
             mIsoTP.SendData(request.Bytes.ToArray)
         End Sub

@@ -518,7 +518,8 @@ Public Class Variabile
 
             Case ProtocolDataType.TYPE_DATE
                 ' DATE, TIME, LTIME, TIME_OF_DAY, LTIME_OF_DAY, DATE_AND_LTIME and S5TIME are
-                ' decoded from the bytes as given, with no Array.Reverse, unlike INT or DINT.
+                ' big-endian like INT or DINT, as the write side sends them.
+                Array.Reverse(bytes)
                 Dim val As UInt16 = BitConverter.ToUInt16(bytes, 0)
                 obj = New DateTime(1990, 1, 1).AddDays(val)
 
@@ -535,12 +536,14 @@ Public Class Variabile
                 obj = BitConverter.ToInt32(bytes, 0)
 
             Case ProtocolDataType.TYPE_TIME_OF_DAY
+                Array.Reverse(bytes)
                 Dim num As Int32 = BitConverter.ToInt32(bytes, 0)
                 If num < 0 OrElse num > 86399999 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
                 obj = num
 
 
             Case ProtocolDataType.TYPE_DATE_AND_LTIME
+                Array.Reverse(bytes)
                 obj = BitConverter.ToInt64(bytes, 0)
 
             Case ProtocolDataType.TYPE_DTL
@@ -565,11 +568,13 @@ Public Class Variabile
                 obj = res
 
             Case ProtocolDataType.TYPE_LTIME_OF_DAY
+                Array.Reverse(bytes)
                 Dim num As Int64 = BitConverter.ToInt64(bytes, 0)
                 If num < 0 OrElse num > 86399999999999 Then Throw New Exception(Landador.Risorse.TestiS7.OutOfRange.FormatWith(tipoDati.ToString))
                 obj = num
 
             Case ProtocolDataType.TYPE_TIME
+                Array.Reverse(bytes)
                 If LandadorApplication.Progetto.OpzioniProgetto.TimeFormatIsMS Then
                     obj = BitConverter.ToInt32(bytes, 0)
                 Else
@@ -578,6 +583,7 @@ Public Class Variabile
 
 
             Case ProtocolDataType.TYPE_LTIME
+                Array.Reverse(bytes)
                 If LandadorApplication.Progetto.OpzioniProgetto.TimeFormatIsMS Then
                     obj = BitConverter.ToInt64(bytes, 0)
                 Else
@@ -585,6 +591,7 @@ Public Class Variabile
                 End If
 
             Case ProtocolDataType.TYPE_S5TIME
+                Array.Reverse(bytes)
                 obj = DriverProtocollo.S5Time_To_Millisecons(BitConverter.ToUInt16(bytes, 0))
 
             Case ProtocolDataType.TYPE_BCD
@@ -902,7 +909,7 @@ Public Class Variabile
                         ' The value is days since 1990-01-01 as a UInt16. For example, 1990-01-02
                         ' gives 1. About 65535 days past 1990 is why the upper bound is
                         ' 2168-12-31.
-                        Dim num As UInt16 = CType(((d - New Date(1990, 1, 1)).TotalDays), UInt16)
+                        Dim num As UInt16 = CType(((d.Date - New Date(1990, 1, 1)).TotalDays), UInt16)
                         valueToWrite = num
                         bytesToWrite = BitConverter.GetBytes(num)
                     Else
@@ -1054,6 +1061,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
                 Case ProtocolDataType.TYPE_ARRAY_SINT
                     If rowValue.GetType Is GetType(String) Then
@@ -1085,6 +1094,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
                 Case ProtocolDataType.TYPE_ARRAY_INT
                     If rowValue.GetType Is GetType(String) Then
@@ -1134,6 +1145,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
 
                 Case ProtocolDataType.TYPE_ARRAY_WORD, ProtocolDataType.TYPE_ARRAY_UINT
@@ -1177,6 +1190,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
 
                 Case ProtocolDataType.TYPE_ARRAY_DINT
@@ -1222,6 +1237,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
                 Case ProtocolDataType.TYPE_ARRAY_DWORD, ProtocolDataType.TYPE_ARRAY_UDINT
                     If rowValue.GetType Is GetType(String) Then
@@ -1265,6 +1282,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
                 Case ProtocolDataType.TYPE_ARRAY_LINT
                     If TypeOf (rowValue) Is String Then
@@ -1307,6 +1326,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
 
                 Case ProtocolDataType.TYPE_ARRAY_LWORD, ProtocolDataType.TYPE_ARRAY_ULINT
@@ -1347,6 +1368,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
 
                 Case ProtocolDataType.TYPE_ARRAY_REAL
@@ -1391,6 +1414,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
 
                 Case ProtocolDataType.TYPE_ARRAY_LREAL
@@ -1431,6 +1456,8 @@ Public Class Variabile
                         Else
                             errorStr = Landador.Risorse.TestiS7.BadDataTooManyElements
                         End If
+                    Else
+                        errorStr = Landador.Risorse.TestiS7.BadDatatype
                     End If
                 Case Else
                     errorStr = Landador.Risorse.TestiS7.BadDatatype

@@ -80,9 +80,7 @@ Namespace Reg
             Dim serializer As New XmlSerializer(GetType(ApplicationInfo))
             serializer.Serialize(stream, Me)
             stream.Position = 0
-            ' GetBuffer returns the stream's internal array, whose length can be greater than
-            ' stream.Length, so trailing unused bytes may follow the XML.
-            Return stream.GetBuffer
+            Return stream.ToArray
         End Function
 
         ''' <summary>

@@ -97,8 +97,8 @@ Module Program
                 Dim tc As Boolean = (code = &H1C OrElse code = &H1D)   ' counters/timers: 2 bytes each
                 param.AddRange(New Byte() {pdu(p), 1})
                 If pdu(p) = 4 Then
-                    ' The driver sends the start as a bit address for every area (timers too).
-                    Dim start As Integer = (addr >> 3) * If(tc, 2, 1)
+                    ' The start is a bit address, or the number of a counter or timer.
+                    Dim start As Integer = If(tc, addr * 2, addr >> 3)
                     Dim n As Integer = count * If(tc, 2, 1)
                     data.AddRange(New Byte() {&HFF, CByte(If(tc, 9, 4)), CByte(((n * If(tc, 1, 8)) >> 8) And &HFF), CByte((n * If(tc, 1, 8)) And &HFF)})
                     data.AddRange(mem.Skip(start).Take(n))

@@ -49,7 +49,10 @@ Public Class AppTests
         Dim mbv As New Variable With {.Name = "V1", .AddressBase1 = 1, .DataType = ModbusSlaveDataType.WordInteger}
         slave.MemoryAreas("HR").Variables.Add(mbv)
         p.Slaves.Add(slave)
-        p.Mappings.Add(New Mapping.Mapping(New Mapping.S7Map(p.Connessioni(0).Variabili(0)), New ModbusSlaveMap(mbv)))
+        ' A second mapping to the same Modbus variable is dropped on restore.
+        For i = 1 To 2
+            p.Mappings.Add(New Mapping.Mapping(New Mapping.S7Map(p.Connessioni(0).Variabili(0)), New ModbusSlaveMap(mbv)))
+        Next
         p.Save(mFile)
 
         Dim r = Project.Restore(mFile)

@@ -70,6 +70,11 @@ Public Class DriverTests
         ' A TPKT length that is not the frame's.
         ch.Ricevi("03-00-00-20-02-F0-80")
         Assert.StartsWith(Landador.Risorse.TestiS7.BadTPKT, errore)
+        ' Counters and timers are addressed by number, not by bit address.
+        s7.ReadBytes(ProtocolArea.Counter, 0, 3, 1)
+        Assert.EndsWith("1C-00-00-03", ch.Inviati.Last)
+        ' A one-bit item carries one byte.
+        Assert.NotNull(PDU_Data.GetFromBytes(New Byte() {&HFF, 3, 0, 1, 1}, True))
     End Sub
 
     <Fact>
@@ -90,6 +95,7 @@ Public Class DriverTests
         Assert.Null(DriverProtocollo.GetVarFromString(CpuTypes.S7_300_400, "VW5", err))
         Assert.Equal("S7 Expression: VW5 - Bad Address: VW5", err)
         Assert.Null(DriverProtocollo.GetVarFromString(CpuTypes.S7_300_400, "T5", err))
+        Assert.Null(DriverProtocollo.GetVarFromString(CpuTypes.S7_300_400, "DB1.DBX", err))
     End Sub
 
     <Fact>
@@ -111,6 +117,15 @@ Public Class DriverTests
         v.TipoDati = ProtocolDataType.TYPE_DATE_AND_TIME
         Assert.Equal(New DateTime(2023, 1, 2, 3, 4, 5, 678), v.ByteToValore(New Byte() {&H23, 1, 2, 3, 4, 5, &H67, &H81}))
         Assert.Throws(Of Exception)(Function() v.ByteToValore(New Byte() {&H23, 1, 2, &H25, 4, 5, 0, 0}))
+        ' A DATE keeps its day whatever the hour, and reads back as written.
+        v = parse("MW0")
+        v.TipoDati = ProtocolDataType.TYPE_DATE
+        v.Value = New DateTime(2024, 5, 6, 15, 0, 0)
+        Assert.Equal(New DateTime(2024, 5, 6), v.ByteToValore(v.ValoreToByte))
+        ' An array of another element type is refused.
+        v = parse("MW0:INT[2]")
+        v.Value = New Integer() {1, 2}
+        Assert.Null(v.ValoreToByte)
     End Sub
 
     <Fact>
@@ -132,8 +147,9 @@ Public Class DriverTests
         Dim plc As Process = avviaPlc(port)
         Dim conn As New Connessione With {.Name = "PLC", .HostRemoto = "127.0.0.1", .PortaRemota = port}
         Try
-            Dim vars As Variabile() = {parse("DB1.DBW0:INT,100"), parse("M12.3,100"), parse("DB1.DBB8:LINT[2],100"), parse("AW4:DINT,100"), parse("DB7.DBB0:STRING[8],100")}
-            Dim valori As Object() = {CShort(-1234), True, New Long() {1, -2}, 123456, "ciao"}
+            Dim vars As Variabile() = {parse("DB1.DBW0:INT,100"), parse("M12.3,100"), parse("DB1.DBB8:LINT[2],100"), parse("AW4:DINT,100"), parse("DB7.DBB0:STRING[8],100"),
+                                   parse("DB1.DBB24:LREAL[2],100"), parse("DB1.DBB40:ULINT[2],100")}
+            Dim valori As Object() = {CShort(-1234), True, New Long() {1, -2}, 123456, "ciao", New Double() {1.5, -2.25}, New ULong() {3, 4}}
             For Each v In vars
                 conn.Variabili.Add(v)
             Next
