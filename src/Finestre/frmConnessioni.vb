@@ -250,7 +250,7 @@ Friend Class frmConnessioni
             .Timeout = txtTimeout.Value
             ' Rounds down to an even byte count, e.g. 101 becomes 100; the control is updated too
             ' so the form shows the stored value.
-            txtMaxByteData.Value = CInt(txtMaxByteData.Value) \ 2 * 2
+            txtMaxByteData.Value = (CInt(txtMaxByteData.Value) \ 2) * 2
             .MaxByteData = txtMaxByteData.Value
             .EnableRefreshTime = chkEnableRefreshTime.Checked
             .RefreshTime = txtRefreshTime.Value
@@ -407,8 +407,8 @@ Friend Class frmConnessioni
             txtDelay.ValueChanged, txtDescrizione.TextChanged, _
             txtTimeout.ValueChanged, txtMaxByteData.ValueChanged, chkEnableRefreshTime.CheckedChanged, txtRefreshTime.ValueChanged
         ' Any change to these controls, description included, rewrites all eight TSAP fields from
-        ' the CPU type, rack and slot.
-        updateTSAP()
+        ' the CPU type, rack and slot; Logo! keeps the TSAP values entered or loaded.
+        If cmbCpuType.SelectedIndex <> 3 Then updateTSAP()
         modifica(True)
     End Sub
 

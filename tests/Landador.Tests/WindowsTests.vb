@@ -115,6 +115,34 @@ Public Class WindowsTests
     End Sub
 
     <Fact>
+    Public Sub ConnectionDialogKeepsLogoTsapsAndStoresAnEvenMaxByteWhileRunning()
+        Dim conn As Connessione = connessione("PLC1", intero("V", 0))
+        conn.CpuType = CpuTypes.Logo
+        conn.RemoteTSAP = &H301US
+        Dim applica As MethodInfo = GetType(frmConnessioni).GetMethod("applica", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Using f As New frmConnessioni(modMain.LandadorApplication, mForm.GetNodoConnessione(conn))
+            f.Show(mForm)
+            f.txtDescrizione.Text = "x"
+            applica.Invoke(f, Nothing)
+        End Using
+        Assert.Equal(&H301US, conn.RemoteTSAP)
+
+        mForm.msStrumentiSimulation.Checked = True
+        mForm.msStart.PerformClick()
+        Try
+            Using f As New frmConnessioni(modMain.LandadorApplication, mForm.GetNodoConnessione(conn))
+                f.Show(mForm)
+                f.txtMaxByteData.Value = 101
+                applica.Invoke(f, Nothing)
+            End Using
+            Assert.Equal(100, conn.MaxByteData)
+        Finally
+            mForm.msStop.PerformClick()
+            mForm.msStrumentiSimulation.Checked = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ValueTypedInTheNewValueColumnIsWrittenWhileRunning()
         Dim v As Variabile = intero("Giri", 0)
         connessione("PLC1", v)
