@@ -134,7 +134,7 @@ Friend Class frmImportS7
                     If result = frmMsgCopia.FormCopiaReturn.Cancel Then
                         Exit For
                     ElseIf result = frmMsgCopia.FormCopiaReturn.Overwrite OrElse result = frmMsgCopia.FormCopiaReturn.OverwriteAll Then
-                        ' Overwrite updates only the address, type and description fields; Length,
+                        ' Overwrite updates only the address, type, length and description fields;
                         ' RefreshTime and Attivo of the existing variable keep their values.
                         Dim vExist As Variabile = mConn.GetVariabile(v.Name)
                         With vExist
@@ -143,6 +143,7 @@ Friend Class frmImportS7
                             .Indirizzo = v.Indirizzo
                             .Bit = v.Bit
                             .TipoDati = v.TipoDati
+                            .Length = v.Length
                             .Description = v.Description
                         End With
                         mLandadorApplication.Modificato = True

@@ -190,6 +190,7 @@ Namespace Finestre
                                 wVar.Indirizzo = var.Indirizzo
                                 wVar.Bit = var.Bit
                                 wVar.TipoDati = var.TipoDati
+                                wVar.Length = var.Length
                                 wVar.RefreshTime = var.RefreshTime
                                 wVar.Attivo = var.Attivo
                                 wVar.Description = var.Description

@@ -48,13 +48,25 @@ Public Class WindowsTests
         Return c
     End Function
 
+    ''' <summary>Answers the next duplicate-name dialog with its first button, Overwrite.</summary>
+    Private Shared Sub sovrascrivi()
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim f = Application.OpenForms.OfType(Of frmMsgCopia)().FirstOrDefault()
+                               If f Is Nothing Then Return
+                               t.Stop()
+                               f.Controls.OfType(Of Button)().First().PerformClick()
+                           End Sub
+        t.Start()
+    End Sub
+
     Private Shared Function intero(nome As String, indirizzo As Integer) As Variabile
         Return New Variabile With {.Name = nome, .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = indirizzo,
             .TipoDati = ProtocolDataType.TYPE_INT, .Bit = -1, .RefreshTime = 500, .Attivo = True, .Description = "d"}
     End Function
 
     <Fact>
-    Public Sub CsvExportReadsBackAndRejectsAnOutOfRangeRow()
+    Public Sub CsvExportReadsBackRejectsAnOutOfRangeRowAndImportsOverwriteTheLength()
         Dim b As New Variabile With {.Name = "Marcia", .Tipo = ProtocolArea.Merker, .DataBlock = 1, .Indirizzo = 10,
             .TipoDati = ProtocolDataType.TYPE_BOOL, .Bit = 3, .RefreshTime = 1000, .Attivo = False, .Description = "motore"}
         Dim csv As String = CStr(chiama("getExportStr", connessione("PLC1", b, intero("Giri", 65535))))
@@ -69,6 +81,19 @@ Public Class WindowsTests
         Assert.False(r.Attivo)
         Assert.Equal("motore", r.Description)
         Assert.Equal(65535, dst.Variabili(1).Indirizzo)
+
+        sovrascrivi()
+        chiama("doImport", dst, csv.Substring(0, csv.IndexOf(vbLf) + 1) & "Giri;DataBlock;1;4;-1;TYPE_STRING;8;1000;True;x" & vbCrLf)
+        Assert.Equal({CInt(ProtocolDataType.TYPE_STRING), 8}, {dst.Variabili(1).TipoDati, dst.Variabili(1).Length})
+
+        Dim s7 As New S7Project.DataSet.VariablesDS.VariablesDataTable()
+        s7.AddVariablesRow("Marcia", "DB1", 1, 20, -1, "STRING[6]", 6, "y")
+        Using f As New frmImportS7(modMain.LandadorApplication, s7, dst)
+            f.Show(mForm)
+            sovrascrivi()
+            GetType(frmImportS7).GetMethod("btnImportaAll_Click", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {Nothing, EventArgs.Empty})
+        End Using
+        Assert.Equal({CInt(ProtocolDataType.TYPE_STRING), 6}, {r.TipoDati, r.Length})
     End Sub
 
     <Fact>
