@@ -386,7 +386,7 @@ Partial Friend Class frmMain
 
     Dim nodo As TreeNode = Me.TV.SelectedNode
     ' Only updates for the selected connection, or for one of its area nodes, refresh the grid.
-    If nodo IsNot nodoConnessione AndAlso nodo.Parent IsNot nodoConnessione Then Exit Sub
+    If nodo Is Nothing OrElse (nodo IsNot nodoConnessione AndAlso nodo.Parent IsNot nodoConnessione) Then Exit Sub
 
     Dim q2 As Date = Now
     ' Throttle: the grid rebinds only when more than 400 ms have passed since the last refresh.

@@ -168,7 +168,7 @@ Public Class WindowsTests
     End Sub
 
     <Fact>
-    Public Sub ValueTypedInTheNewValueColumnIsWrittenWhileRunning()
+    Public Sub ValueTypedInTheNewValueColumnIsWrittenWhileRunningAndUpdatesNeedNoSelectedNode()
         Dim v As Variabile = intero("Giri", 0)
         connessione("PLC1", v)
         mForm.msStrumentiSimulation.Checked = True
@@ -180,6 +180,8 @@ Public Class WindowsTests
                 Threading.Thread.Sleep(10)
             Next
             Assert.Equal(CShort(55), v.Value)
+            mForm.TV.SelectedNode = Nothing
+            mForm.VariablesUpdate(mForm.GetNodoConnessione(v.Connessione))
         Finally
             mForm.msStop.PerformClick()
             mForm.msStrumentiSimulation.Checked = False
