@@ -141,6 +141,7 @@ Friend Class frmModbusMapping
                     If bitS > 0 Then
                         ' 07/01/2009 Gestiti orfani
                         lngWordCount += 1
+                        bitS = 0
                     End If
                 End If
             Next
@@ -156,6 +157,7 @@ Friend Class frmModbusMapping
                     ' 07/01/2009 Gestiti orfani
                     bitStartingAddress = 0
                     addr += 1
+                    varFreeAddr = False
                 End If
                 vm = New Variable
                 With vm
@@ -174,6 +176,7 @@ Friend Class frmModbusMapping
                         If bitStartingAddress = 16 Then
                             bitStartingAddress = 0
                             addr += 1
+                            varFreeAddr = False
                         Else
                             varFreeAddr = True
                         End If

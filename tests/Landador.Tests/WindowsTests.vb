@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Landador.Driver
 Imports Landador.Finestre
+Imports Landador.Modbus
 
 ''' <summary>
 ''' The main window's jobs on a shown frmMain (run under xvfb-run): CSV export/import, paste and
@@ -164,6 +165,32 @@ Public Class WindowsTests
         Finally
             mForm.msStop.PerformClick()
             mForm.msStrumentiSimulation.Checked = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ModbusDropPacksABoolThenWordsWithoutGapsAndKeepsTheNextVariable()
+        Dim app As LandadorApplication = modMain.LandadorApplication
+        Dim b As New Variabile With {.Name = "B", .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = 10,
+            .TipoDati = ProtocolDataType.TYPE_BOOL, .Bit = 0, .RefreshTime = 500, .Attivo = True}
+        Dim conn As Connessione = connessione("PLC1", b, intero("A", 0), intero("C", 2))
+        Dim hr As New MemoryArea With {.Name = "HR", .AreaType = MemoryAreaType.HoldingRegisters, .StartAddress = 1, .Size = 10}
+        hr.Variables.Add(New Variable With {.Name = "old", .AddressBase1 = 4, .DataType = ModbusSlaveDataType.WordInteger})
+        Dim slave As New ModbusSlave With {.Name = "S1", .IPAddress = "127.0.0.1"}
+        slave.MemoryAreas.Add(hr)
+        app.Progetto.Slaves.Add(slave)
+        Try
+            Using f As New frmModbusMapping(app)
+                f.Show(mForm)
+                Dim grd As DataGridView = GetType(ModbusUI.ModbusSlaveControl).GetField("_grd", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f.ModbusSlave)
+                grd.CurrentCell = grd.Rows(0).Cells(0)
+                GetType(frmModbusMapping).GetMethod("dragDropVar", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {conn.Variabili.ToList()})
+            End Using
+            Assert.Equal({4, 1, 2, 3}, hr.Variables.Select(Function(v) CInt(v.AddressBase1)).ToArray())
+        Finally
+            app.Progetto.Slaves.Remove(slave)
+            app.Progetto.Mappings.Clear()
+            app.Progetto.DictionaryVars.Clear()
         End Try
     End Sub
 
