@@ -428,13 +428,14 @@ Friend Class frmVariabili
         v = mVariabile
         txtNome.Text = v.Name
         ' The area is set first because it reloads the data-type list that the selection below
-        ' picks from.
+        ' picks from. The data type comes before address and bit, since its handler sets the
+        ' address limits and resets the bit.
         cmbTipo.SelectedValue = v.Tipo
+        cmbTipoDati.SelectedValue = v.TipoDati
         ControlExtensions.SetValue(DirectCast(txtDB, NumericUpDown), CInt(v.DataBlock))
         ControlExtensions.SetValue(DirectCast(txtIndirizzo, NumericUpDown), (v.Indirizzo))
         cmbBit.SelectedIndex = v.Bit
         ControlExtensions.SetValue(DirectCast(txtLength, NumericUpDown), v.Length)
-        cmbTipoDati.SelectedValue = v.TipoDati
         ControlExtensions.SetValue(DirectCast(txtRefreshTime, NumericUpDown), v.RefreshTime)
         chkAttivo.Checked = v.Attivo
         txtDescrizione.Text = v.Description

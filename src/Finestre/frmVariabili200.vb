@@ -383,13 +383,14 @@ Friend Class frmVariabili200
     Private Sub toFrm()
         With mVariabile
             txtNome.Text = .Name
-            ' The area is set first because its handler rebuilds the data type list and address
-            ' limits that the following lines rely on.
+            ' The area is set first because its handler rebuilds the data type list, then the
+            ' data type, whose handler sets the address limits and resets the bit that the
+            ' following lines load.
             cmbTipo.SelectedValue = .Tipo
+            cmbTipoDati.SelectedValue = .TipoDati
             setUpDownValue(txtIndirizzo, .Indirizzo)
             cmbBit.SelectedIndex = .Bit
             setUpDownValue(txtLength, .Length)
-            cmbTipoDati.SelectedValue = .TipoDati
             setUpDownValue(txtRefreshTime, .RefreshTime)
             chkAttivo.Checked = .Attivo
             txtDescrizione.Text = .Description

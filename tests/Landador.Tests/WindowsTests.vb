@@ -141,6 +141,21 @@ Public Class WindowsTests
     End Sub
 
     <Fact>
+    Public Sub VariableDialogsShowThePagedBit()
+        For Each tipo As Type In {GetType(frmVariabili), GetType(frmVariabili200)}
+            Dim b As New Variabile With {.Name = "B", .Tipo = ProtocolArea.DataBlock, .DataBlock = 1, .Indirizzo = 10,
+                .TipoDati = ProtocolDataType.TYPE_BOOL, .Bit = 5, .RefreshTime = 1000, .Attivo = True}
+            Dim conn As Connessione = connessione(tipo.Name, intero("I", 0), b)
+            If tipo Is GetType(frmVariabili200) Then conn.CpuType = CpuTypes.S7_200
+            Using f As Form = CType(Activator.CreateInstance(tipo, modMain.LandadorApplication, mForm.GetNodoConnessione(conn), conn.Variabili(0)), Form)
+                f.Show(mForm)
+                tipo.GetMethod("doScroll", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, {1})
+                Assert.Equal(5, CType(tipo.GetProperty("cmbBit", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f), ComboBox).SelectedIndex)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ConnectionDialogKeepsLogoTsapsAndStoresAnEvenMaxByteWhileRunning()
         Dim conn As Connessione = connessione("PLC1", intero("V", 0))
         conn.CpuType = CpuTypes.Logo
