@@ -190,6 +190,7 @@ Friend Class NodoConnessione
                 ' Setting a WithEvents field to Nothing detaches its handlers. After that,
                 ' UpdateSubNodes only clears the children.
                 Me.mConn = Nothing
+                mTimer.Dispose()
             End If
         End If
         Me.disposedValue = True

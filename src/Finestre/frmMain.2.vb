@@ -256,6 +256,7 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
     Private Sub msStrumentiOpzioni_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStrumentiOpzioni.Click
         Dim opzioni As New frmOpzioni(mLandadorApplication)
         opzioni.ShowDialog(Me)
+        opzioni.Dispose()
         ' Runs whatever the dialog result, since the options may have changed the date and time
         ' format.
         updateDateTimeFormat()

@@ -174,6 +174,7 @@ Partial Friend Class frmMain
     Private Sub msAddConnessione_Click(ByVal sender As Object, ByVal e As EventArgs) Handles msAddConnessione.Click
         Dim frm As New frmConnessioni(mLandadorApplication)
         frm.ShowDialog(Me)
+        frm.Dispose()
     End Sub
 
     Private Sub msAddVariabile_Click(ByVal sender As Object, ByVal e As EventArgs) Handles msAddVariabile.Click

@@ -179,8 +179,8 @@ Namespace Finestre
 
                             If risposta = frmMsgCopia.FormCopiaReturn.Cancel Then
                                 ' Cancel leaves the whole import at once: rows already added to
-                                ' conn stay there, and the updateTV call at the end is skipped.
-                                Exit Sub
+                                ' conn stay there, and the updateTV call at the end shows them.
+                                Exit For
                             End If
 
                             If risposta = frmMsgCopia.FormCopiaReturn.Overwrite OrElse risposta = frmMsgCopia.FormCopiaReturn.OverwriteAll Then
@@ -674,7 +674,7 @@ Namespace Finestre
         Private Sub msEditTaglia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles msEditTaglia.Click
             ' Cut is copy followed by delete. Both act on whatever getSelectedControl reports, so
             ' focus must not change between them.
-            If grdVariabili.Selection.IsValid Then
+            If getSelectedControl() <> SelectedControl.Variables OrElse grdVariabili.Selection.IsValid Then
                 msEditCopia.PerformClick()
                 msEditElimina.PerformClick()
             End If
