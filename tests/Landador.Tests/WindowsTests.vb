@@ -176,11 +176,11 @@ Public Class WindowsTests
                 f.txtMaxByteData.Value = 101
                 applica.Invoke(f, Nothing)
             End Using
-            Assert.Equal(100, conn.MaxByteData)
         Finally
             mForm.msStop.PerformClick()
             mForm.msStrumentiSimulation.Checked = False
         End Try
+        Assert.Equal(100, conn.MaxByteData)
     End Sub
 
     <Fact>
