@@ -179,8 +179,8 @@ Namespace Finestre
 
                             If risposta = frmMsgCopia.FormCopiaReturn.Cancel Then
                                 ' Cancel leaves the whole import at once: rows already added to
-                                ' conn stay there, and the updateTV call at the end is skipped.
-                                Exit Sub
+                                ' conn stay there, and the updateTV call at the end shows them.
+                                Exit For
                             End If
 
                             If risposta = frmMsgCopia.FormCopiaReturn.Overwrite OrElse risposta = frmMsgCopia.FormCopiaReturn.OverwriteAll Then
@@ -190,6 +190,7 @@ Namespace Finestre
                                 wVar.Indirizzo = var.Indirizzo
                                 wVar.Bit = var.Bit
                                 wVar.TipoDati = var.TipoDati
+                                wVar.Length = var.Length
                                 wVar.RefreshTime = var.RefreshTime
                                 wVar.Attivo = var.Attivo
                                 wVar.Description = var.Description
@@ -673,7 +674,7 @@ Namespace Finestre
         Private Sub msEditTaglia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles msEditTaglia.Click
             ' Cut is copy followed by delete. Both act on whatever getSelectedControl reports, so
             ' focus must not change between them.
-            If grdVariabili.Selection.IsValid Then
+            If getSelectedControl() <> SelectedControl.Variables OrElse grdVariabili.Selection.IsValid Then
                 msEditCopia.PerformClick()
                 msEditElimina.PerformClick()
             End If
