@@ -95,10 +95,10 @@ Module Program
                 Dim addr As Integer = pdu(p + 11) * 65536 + pdu(p + 12) * 256 + pdu(p + 13)
                 Dim mem As Byte() = area(code, db)
                 Dim tc As Boolean = (code = &H1C OrElse code = &H1D)   ' counters/timers: 2 bytes each
+                ' The start is a bit address, or the number of a counter or timer.
+                Dim start As Integer = If(tc, addr * 2, addr >> 3)
                 param.AddRange(New Byte() {pdu(p), 1})
                 If pdu(p) = 4 Then
-                    ' The start is a bit address, or the number of a counter or timer.
-                    Dim start As Integer = If(tc, addr * 2, addr >> 3)
                     Dim n As Integer = count * If(tc, 2, 1)
                     data.AddRange(New Byte() {&HFF, CByte(If(tc, 9, 4)), CByte(((n * If(tc, 1, 8)) >> 8) And &HFF), CByte((n * If(tc, 1, 8)) And &HFF)})
                     data.AddRange(mem.Skip(start).Take(n))
@@ -108,7 +108,6 @@ Module Program
                         Dim mask As Byte = CByte(1 << (addr And 7))
                         If pdu(d) <> 0 Then mem(addr >> 3) = mem(addr >> 3) Or mask Else mem(addr >> 3) = mem(addr >> 3) And Not mask
                     Else
-                        Dim start As Integer = If(tc, addr * 2, addr >> 3)
                         Array.Copy(pdu, d, mem, start, pdu.Length - d)
                     End If
                     data.Add(&HFF)
