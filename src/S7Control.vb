@@ -152,18 +152,20 @@ Public Class S7Control
 
         For Each var As Variabile In mConnessione.Variabili
             Select Case mTipoEsportazione
-                ' For Modbus every TipoDati except 7 to 15 inclusive is kept. For the database
-                ' only the listed codes are kept. Any other export type adds nothing.
+                ' For Modbus every TipoDati except TYPE_TIME to TYPE_ARRAY_BYTE inclusive is kept. For
+                ' the database only the listed types are kept. Any other export type adds nothing.
                 Case TipoEsportazione.ToModbus
                     Select Case var.TipoDati
-                        Case 7 To 15
+                        Case ProtocolDataType.TYPE_TIME To ProtocolDataType.TYPE_ARRAY_BYTE
                         Case Else
                             mVariabiliValide.Add(var)
                     End Select
 
                 Case TipoEsportazione.ToDatabase
                     Select Case var.TipoDati
-                        Case 0, 1, 2, 4, 6, 11, 14, 25, 28
+                        Case ProtocolDataType.TYPE_BOOL, ProtocolDataType.TYPE_BYTE, ProtocolDataType.TYPE_INT,
+                             ProtocolDataType.TYPE_DINT, ProtocolDataType.TYPE_REAL, ProtocolDataType.TYPE_STRING,
+                             ProtocolDataType.TYPE_DATE_AND_TIME, ProtocolDataType.TYPE_LINT, ProtocolDataType.TYPE_LREAL
                             mVariabiliValide.Add(var)
                     End Select
 
