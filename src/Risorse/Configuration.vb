@@ -125,19 +125,19 @@ Namespace Risorse
         ''' <summary>Estrae il nome dell'errore dalle tabelle 
         ''' </summary>
         ''' <param name="protocol">Codice del protocollo</param>
-        ''' <param name="i">Errore principale</param>
-        ''' <param name="j">Errore secondario</param>
+        ''' <param name="mainCode">Errore principale</param>
+        ''' <param name="subCode">Errore secondario</param>
         ''' <returns>Stringa dell'errore corrispondente</returns>
-        Public Function GetErrorCode(ByVal protocol As Integer, ByVal i As Integer, ByVal j As Integer) As String
+        Public Function GetErrorCode(ByVal protocol As Integer, ByVal mainCode As Integer, ByVal subCode As Integer) As String
             ' Argument order follows the method names: main code then protocol here, and protocol,
             ' main code, sub code for SubCodes.
-            Dim mRow As DefinitionDS.MainCodesRow = mDefinition.MainCodes.FindByMainCodeProtocol(i, protocol)
+            Dim mainRow As DefinitionDS.MainCodesRow = mDefinition.MainCodes.FindByMainCodeProtocol(mainCode, protocol)
             ' An unknown main code gives a fixed text. A known main code with an unknown sub code
             ' gives the main text alone.
-            If mRow Is Nothing Then Return "Undefined error"
-            Dim sRow As DefinitionDS.SubCodesRow = mDefinition.SubCodes.FindByProtocolMainCodeSubCode(protocol, i, j)
-            If sRow Is Nothing Then Return mRow.Errors
-            Return mRow.Errors & " - " & sRow.Errors
+            If mainRow Is Nothing Then Return "Undefined error"
+            Dim subRow As DefinitionDS.SubCodesRow = mDefinition.SubCodes.FindByProtocolMainCodeSubCode(protocol, mainCode, subCode)
+            If subRow Is Nothing Then Return mainRow.Errors
+            Return mainRow.Errors & " - " & subRow.Errors
         End Function
 
         Public Function TipoDatiFindByIDTipoPLC(ByVal tipoPLC As Integer) As DefinitionDS.TipoDatiRow()
