@@ -91,15 +91,13 @@ Namespace Risorse
         ''' con chiave primaria un intero, la chiave deve stare in prima 
         ''' colonna mentre il nome in seconda colonna.
         Public Shared Function GetNomeFromID(ByVal dt As DataTable, ByVal ID As Integer) As String
-            Dim dr As DataRow
             ' Needs the integer key in column 0 and the name in column 1. Only the first match is
             ' used; an empty string means no match.
             Dim rows() As DataRow = dt.Select(dt.Columns(0).ColumnName & "=" & ID)
             If rows.Length = 0 Then
                 Return String.Empty
             Else
-                dr = rows(0)
-                Return dr.Item(1).ToString
+                Return rows(0).Item(1).ToString
             End If
         End Function
 
@@ -107,7 +105,6 @@ Namespace Risorse
         ''' con chiave primaria un intero, la chiave deve stare in prima 
         ''' colonna mentre il nome in seconda colonna.
         Public Shared Function GetIDFromNome(ByVal dt As DataTable, ByVal name As String) As Integer
-            Dim dr As DataRow
             ' Quotes are doubled for the filter expression, e.g. "a'b" becomes "a''b". Nothing is
             ' searched as an empty name.
             Dim safeName As String = If(name, String.Empty).Replace("'", "''")
@@ -116,9 +113,8 @@ Namespace Risorse
                 ' -1 means no match; callers must test for it before using the result as an ID.
                 Return -1
             Else
-                dr = rows(0)
                 ' CInt throws if the key column holds DBNull or a value that is not numeric.
-                Return CInt(dr.Item(0))
+                Return CInt(rows(0).Item(0))
             End If
         End Function
 
