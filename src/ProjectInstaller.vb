@@ -9,19 +9,19 @@ Imports System.ServiceProcess
 
 #Region " Component Designer generated code "
 
-    Friend WithEvents TestServiceProcessInstaller As System.ServiceProcess.ServiceProcessInstaller
-    Friend WithEvents TestServiceInstaller As System.ServiceProcess.ServiceInstaller
+    Friend WithEvents LandadorServiceProcessInstaller As System.ServiceProcess.ServiceProcessInstaller
+    Friend WithEvents LandadorServiceInstaller As System.ServiceProcess.ServiceInstaller
 
 #End Region
 
     Public Sub New()
         MyBase.New()
 
-        TestServiceProcessInstaller = New System.ServiceProcess.ServiceProcessInstaller()
-        TestServiceInstaller = New System.ServiceProcess.ServiceInstaller()
+        LandadorServiceProcessInstaller = New System.ServiceProcess.ServiceProcessInstaller()
+        LandadorServiceInstaller = New System.ServiceProcess.ServiceInstaller()
 
         'Installare il componente
-        With TestServiceProcessInstaller
+        With LandadorServiceProcessInstaller
             ' Runs as LocalSystem. Username and Password are used only with the User account,
             ' so they stay Nothing.
             .Account = ServiceAccount.LocalSystem
@@ -29,8 +29,8 @@ Imports System.ServiceProcess
             .Username = Nothing
         End With
 
-        'Installare il TestServiceInstaller
-        With TestServiceInstaller
+        'Installare il LandadorServiceInstaller
+        With LandadorServiceInstaller
             .Description = "Landador S7.Net to Modbus Service"
             .DisplayName = .Description
             ' Must equal the ServiceName set in the LandadorService constructor, or the
@@ -41,7 +41,7 @@ Imports System.ServiceProcess
         End With
 
         'Aggiunta di installer.
-        Installers.AddRange(New Installer() {TestServiceProcessInstaller, TestServiceInstaller})
+        Installers.AddRange(New Installer() {LandadorServiceProcessInstaller, LandadorServiceInstaller})
     End Sub
 
     <System.Diagnostics.DebuggerNonUserCode()>
