@@ -64,8 +64,8 @@ Friend Class LandadorApplication
         Dim err As String = String.Empty
         ' Drops the connection name and its dot before parsing, e.g. "PLC1.DB4.DBW7" becomes
         ' "DB4.DBW7".
-        Dim itemOld As String = item.Substring(chunks(0).Length + 1)
-        Dim var As Variabile = DriverProtocollo.GetVarFromString(con.CpuType, itemOld, err)
+        Dim address As String = item.Substring(chunks(0).Length + 1)
+        Dim var As Variabile = DriverProtocollo.GetVarFromString(con.CpuType, address, err)
 
         If var Is Nothing Then
             'Errore variabile, esci
