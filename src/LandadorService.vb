@@ -75,13 +75,13 @@ Class LandadorService
 #End Region
 
 #Region " Costructor "
-    Public Sub New(ByVal ma As LandadorApplication)
+    Public Sub New(ByVal landadorApplication As LandadorApplication)
         Me.AutoLog = False
         Me.CanShutdown = True
         ' Must equal the ServiceName set in ProjectInstaller.
         Me.ServiceName = "S7.Net2ModbusService"
 
-        mLandadorApplication = ma
+        mLandadorApplication = landadorApplication
     End Sub
 
     <DebuggerNonUserCode()>
