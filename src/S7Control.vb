@@ -27,7 +27,7 @@ Public Class S7Control
         TipoDati = 3
         Bit = 4
         Scaling = 5
-        Descpription = 6
+        Description = 6
     End Enum
 
     ''' <summary>
@@ -95,7 +95,7 @@ Public Class S7Control
             .Cols(grdCols.Tipo).Caption = Risorse.TestiComuni.Tipo
             .Cols(grdCols.Indirizzo).Caption = Risorse.TestiComuni.Indirizzo
             .Cols(grdCols.TipoDati).Caption = Risorse.TestiComuni.TipoDato
-            .Cols(grdCols.Descpription).Caption = Risorse.TestiComuni.Descrizione
+            .Cols(grdCols.Description).Caption = Risorse.TestiComuni.Descrizione
         End With
     End Sub
 
