@@ -9,14 +9,13 @@ Friend Class LandadorApplication
     ''' added at runtime by AddDynamicItem.
     ''' </summary>
     Public Overrides Function PuntiApp() As Integer
-        Dim pt, vpoints As Integer
+        Dim vpoints As Integer
         For Each c As Connessione In Progetto.Connessioni
             For Each v As Variabile In c.Variabili
                 vpoints += v.Points
             Next
         Next
-        pt = vpoints
-        PuntiApp = pt
+        Return vpoints
     End Function
 
     Public Function LicenzaDynamicVarOK() As Boolean
