@@ -157,15 +157,15 @@ Partial Friend Class frmMain
       Me.grdVariabili.Cols(grdVariabiliCols.TipoDati).AllowEditing = Not mLandadorApplication.DriverAvviato
       Me.grdVariabili.Cols(grdVariabiliCols.Name).Style.BackColor = colorBackground
       If mLandadorApplication.DriverAvviato Then
-        Me.grdConnessioni.Cols(grdSubnodesCols.driver).Style.BackColor = colorFixedBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.num).Style.BackColor = colorFixedBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.contr).Style.BackColor = colorFixedBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.Name).Style.BackColor = colorFixedBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.HostRemoto).Style.BackColor = colorFixedBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.PortaRemota).Style.BackColor = colorFixedBackground
         Me.grdVariabili.Cols(grdVariabiliCols.Scalata).Style.BackColor = colorFixedBackground
         Me.grdVariabili.Cols(grdVariabiliCols.TipoDati).Style.BackColor = colorFixedBackground
       Else
-        Me.grdConnessioni.Cols(grdSubnodesCols.driver).Style.BackColor = colorBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.num).Style.BackColor = colorBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.contr).Style.BackColor = colorBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.Name).Style.BackColor = colorBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.HostRemoto).Style.BackColor = colorBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.PortaRemota).Style.BackColor = colorBackground
         Me.grdVariabili.Cols(grdVariabiliCols.Scalata).Style.BackColor = colorBackground
         Me.grdVariabili.Cols(grdVariabiliCols.TipoDati).Style.BackColor = colorBackground
       End If

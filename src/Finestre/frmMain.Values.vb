@@ -246,10 +246,10 @@ Partial Friend Class frmMain
     ''' Column indexes of grdConnessioni that are read-only while the driver runs (Name,
     ''' HostRemoto, PortaRemota).
     ''' </summary>
-    Private Enum grdSubnodesCols
-        driver = 1
-        num = 2
-        contr = 3
+    Private Enum grdConnessioniCols
+        Name = 1
+        HostRemoto = 2
+        PortaRemota = 3
     End Enum
 
     ''' <summary>
