@@ -43,11 +43,11 @@ Partial Friend Class frmMain
         grdConnessioni.Dock = DockStyle.Fill
 
         'Maggiorazione altezza riga griglie
-        Dim MagstiH As Integer = CInt(grdVariabili.Rows(0).HeightDisplay * 1.2)
+        Dim altezzaIntestazione As Integer = CInt(grdVariabili.Rows(0).HeightDisplay * 1.2)
         ' The header row is made 20% taller, measured on grdVariabili and applied to both grids so
         ' they match: 20 px becomes 24, and 21 px becomes 25 because CInt rounds 25.2.
-        grdVariabili.Rows(0).HeightDisplay = MagstiH
-        grdConnessioni.Rows(0).HeightDisplay = MagstiH
+        grdVariabili.Rows(0).HeightDisplay = altezzaIntestazione
+        grdConnessioni.Rows(0).HeightDisplay = altezzaIntestazione
         ' The image list keys must equal the enum names given by ToString. ImageList returns
         ' Nothing for a missing key, which would leave that state without an image.
         mImgVariableMap.Add(Driver.StatoEnum.Disconnesso, MyImageList1.ImageList.Images(Driver.StatoEnum.Disconnesso.ToString))
@@ -498,12 +498,12 @@ Partial Friend Class frmMain
         If (mLandadorApplication.Setting.SettingsFinestraMBSlave IsNot Nothing) Then
             f.Impostazioni = mLandadorApplication.Setting.SettingsFinestraMBSlave
         End If
-        Dim estadd As Boolean = (f.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK)
+        Dim esito As Boolean = (f.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK)
         mLandadorApplication.Setting.SettingsFinestraMBSlave = f.Impostazioni
 
         f.Dispose()
 
-        If estadd Then
+        If esito Then
             msAddMapping.PerformClick()
         End If
     End Sub

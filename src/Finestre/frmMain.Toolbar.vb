@@ -19,8 +19,8 @@ Partial Friend Class frmMain
 
     Public Property Impostazioni() As ImpostazioniFinestra
         Get
-            Dim [IF] As New ImpostazioniFinestra
-            With [IF]
+            Dim impF As New ImpostazioniFinestra
+            With impF
                 .WindowState = Me.WindowState
                 ' Position and size come from the stored mLeft2/mTop2/mWidth2/mHeight2 fields, not
                 ' from the form's current bounds.
@@ -49,7 +49,7 @@ Partial Friend Class frmMain
                 Next
 
             End With
-            Return [IF]
+            Return impF
         End Get
         Set(value As ImpostazioniFinestra)
 

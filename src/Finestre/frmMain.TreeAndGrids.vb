@@ -379,7 +379,7 @@ Partial Friend Class frmMain
   End Sub
 
 #Region "Timer"
-  Private q As Date
+  Private mLastGridRefresh As Date
   Public Sub VariablesUpdate(ByVal nodoConnessione As NodoConnessione)
     'Non faccio la update se sto ridimensionando una colonna
     If mIsColumnResizing Then Exit Sub
@@ -388,15 +388,15 @@ Partial Friend Class frmMain
     ' Only updates for the selected connection, or for one of its area nodes, refresh the grid.
     If nodo Is Nothing OrElse (nodo IsNot nodoConnessione AndAlso nodo.Parent IsNot nodoConnessione) Then Exit Sub
 
-    Dim q2 As Date = Now
+    Dim adesso As Date = Now
     ' Throttle: the grid rebinds only when more than 400 ms have passed since the last refresh.
     ' With updates arriving every 150 ms, only about every third one redraws.
-    If (q2 - q).TotalMilliseconds > 400 Then
+    If (adesso - mLastGridRefresh).TotalMilliseconds > 400 Then
       Me.bsVariabile.ResetBindings(False)
 
       ' The sort glyph is set again from the comparer after each rebind.
       Me.gridShowSort()
-      q = q2
+      mLastGridRefresh = adesso
     End If
   End Sub
 
