@@ -141,10 +141,10 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
         If Me.WindowState = FormWindowState.Normal Then
             ' Only the Normal state updates the stored size and position, so a maximized size is
             ' never saved as the restore size.
-            If Me.Left <> -32000 Then mLeft2 = Me.Left
-            If Me.Top <> -32000 Then mTop2 = Me.Top
-            mWidth2 = Me.Width
-            mHeight2 = Me.Height
+            If Me.Left <> -32000 Then mNormalLeft = Me.Left
+            If Me.Top <> -32000 Then mNormalTop = Me.Top
+            mNormalWidth = Me.Width
+            mNormalHeight = Me.Height
         End If
         If Me.WindowState = FormWindowState.Minimized Then
             ' Minimizing hides the window to the tray icon.

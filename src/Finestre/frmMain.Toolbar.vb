@@ -22,12 +22,12 @@ Partial Friend Class frmMain
             Dim impF As New ImpostazioniFinestra
             With impF
                 .WindowState = Me.WindowState
-                ' Position and size come from the stored mLeft2/mTop2/mWidth2/mHeight2 fields, not
-                ' from the form's current bounds.
-                .Left = mLeft2
-                .Top = mTop2
-                .Width = mWidth2
-                .Height = mHeight2
+                ' Position and size come from the stored mNormalLeft/mNormalTop/mNormalWidth/mNormalHeight
+                ' fields, not from the form's current bounds.
+                .Left = mNormalLeft
+                .Top = mNormalTop
+                .Width = mNormalWidth
+                .Height = mNormalHeight
 
                 .PosSplitter = Splitter.SplitPosition
 

@@ -45,10 +45,10 @@ Namespace Finestre
 
 #Region " Windows Form Designer generated code "
 
-        Private mLeft2 As Integer
-        Private mTop2 As Integer
-        Private mWidth2 As Integer
-        Private mHeight2 As Integer
+        Private mNormalLeft As Integer
+        Private mNormalTop As Integer
+        Private mNormalWidth As Integer
+        Private mNormalHeight As Integer
 
         'Indica lo stato precedente della form       
 
