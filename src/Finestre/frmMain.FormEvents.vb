@@ -579,7 +579,7 @@ Partial Friend Class frmMain
         Return CType(grdVariabili.Rows(row).DataSource, Driver.Variabile)
     End Function
 
-    Private Function getS7ValExtension() As String
+    Private Function getS7ValExtensionFilter() As String
         Dim ext As String = "S7val"
         ' For example, this gives "File S7val (*.S7val)|*.S7val".
         Return "File {0} (*.{0})|*.{0}".FormatWith(ext)
@@ -589,7 +589,7 @@ Partial Friend Class frmMain
         Dim nodoConnessione As NodoConnessione = getSelectedNodeConnessione()
         If nodoConnessione IsNot Nothing Then
             Dim dialog As New SaveFileDialog With {
-                .Filter = getS7ValExtension(),
+                .Filter = getS7ValExtensionFilter(),
                 .FilterIndex = 1,
                 .RestoreDirectory = True
             }
@@ -682,7 +682,7 @@ Partial Friend Class frmMain
 
     Private Sub btnCaricaValori_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCaricaValori.Click
         Dim dialog As New OpenFileDialog With {
-            .Filter = getS7ValExtension(),
+            .Filter = getS7ValExtensionFilter(),
             .Multiselect = False,
             .CheckFileExists = True,
             .FilterIndex = 1,

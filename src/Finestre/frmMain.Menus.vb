@@ -298,7 +298,7 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
         ' The window's TopMost always follows the menu check mark.
         Me.TopMost = msStrumentiTopMost.Checked
     End Sub
-    Private Sub msStrumentiXX_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStrumentiInglese.Click, msStrumentiItaliano.Click
+    Private Sub msStrumentiLingua_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStrumentiInglese.Click, msStrumentiItaliano.Click
         ' Captured before the language change and applied again afterwards.
         Dim impF As Landador.ImpostazioniFinestra = Impostazioni
         If sender Is msStrumentiItaliano Then
