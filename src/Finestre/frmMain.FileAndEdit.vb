@@ -234,7 +234,7 @@ Namespace Finestre
 
             'Controllo del type.
             Dim type As ProtocolArea
-            Dim doubleB As UShort
+            Dim numeroDB As UShort
             Dim intI As Integer
             Dim datatype As ProtocolDataType
             Try
@@ -248,15 +248,15 @@ Namespace Finestre
             wvar.Tipo = type
 
             'Controllo del DBNumber per i DB
-            If UInt16.TryParse(cols(2).Trim, doubleB) Then
-                If doubleB < 1 Then
+            If UInt16.TryParse(cols(2).Trim, numeroDB) Then
+                If numeroDB < 1 Then
                     errorStr = ("DB < 1")
                     Return False
-                ElseIf doubleB > 65536 Then
+                ElseIf numeroDB > 65536 Then
                     errorStr = ("DB > 65536")
                     Return False
                 End If
-                wvar.DataBlock = doubleB
+                wvar.DataBlock = numeroDB
             Else
                 errorStr = String.Concat("DataBlock", TestiCommon.ImportErrorIntValue)
                 Return False
