@@ -163,23 +163,23 @@ Friend Class frmVariabili
             Me.txtRefreshTime.BackColor = Color.AliceBlue
         End If
         'Range di valori per scalatura
-        Dim myDouble As String
+        Dim limiteScalatura As String
         ' The scaling limits are formatted like the user's input. A neutral culture falls back to
         ' the default formatting.
         If System.Globalization.CultureInfo.CurrentUICulture.IsNeutralCulture Then
-            myDouble = (-1.7798941929329858E+308).ToString()
+            limiteScalatura = (-1.7798941929329858E+308).ToString()
         Else
-            myDouble = (-1.7798941929329858E+308).ToString(System.Globalization.CultureInfo.CurrentUICulture)
+            limiteScalatura = (-1.7798941929329858E+308).ToString(System.Globalization.CultureInfo.CurrentUICulture)
         End If
-        Me.txtScaledHigh.MinValue = myDouble
-        Me.txtScaledLow.MinValue = myDouble
+        Me.txtScaledHigh.MinValue = limiteScalatura
+        Me.txtScaledLow.MinValue = limiteScalatura
         If System.Globalization.CultureInfo.CurrentUICulture.IsNeutralCulture Then
-            myDouble = (1.7798941929329858E+308).ToString()
+            limiteScalatura = (1.7798941929329858E+308).ToString()
         Else
-            myDouble = (1.7798941929329858E+308).ToString(System.Globalization.CultureInfo.CurrentUICulture)
+            limiteScalatura = (1.7798941929329858E+308).ToString(System.Globalization.CultureInfo.CurrentUICulture)
         End If
-        Me.txtScaledHigh.MaxValue = myDouble
-        Me.txtScaledLow.MaxValue = myDouble
+        Me.txtScaledHigh.MaxValue = limiteScalatura
+        Me.txtScaledLow.MaxValue = limiteScalatura
 
         If mNuova Then
             ' This fills in the defaults for a new variable.
@@ -296,7 +296,7 @@ Friend Class frmVariabili
         End If
     End Sub
 
-    Private Sub setUpDownValue1(ByVal ud As NumericUpDown, ByVal value As Integer)
+    Private Sub setUpDownValue(ByVal ud As NumericUpDown, ByVal value As Integer)
         Dim newV As New Decimal(value)
         If newV < ud.Minimum Then
             newV = ud.Minimum
