@@ -57,7 +57,7 @@ Friend Class frmImportS7
                 v = New Variabile()
                 With v
                     .Name = vr.NAME
-                    .Tipo = CType(getS7AreaType(vr.AREA), Byte)
+                    .Tipo = getS7AreaType(vr.AREA)
                     ' A block number is kept only for data block areas; every other area gets 0.
                     If .Tipo = ProtocolArea.DataBlock Then
                         .DataBlock = vr.BlockNumber

@@ -227,7 +227,7 @@ Partial Friend Class frmMain
 #End Region
 
   Private Sub grd_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles grdVariabili.AfterEdit, grdConnessioni.AfterEdit
-    If CType(sender, C1FlexGrid) Is Me.grdVariabili Then
+    If sender Is Me.grdVariabili Then
       ' Editing the NuovoValore column writes a value to the device, not the configuration, so it
       ' does not mark the project as modified.
       If e.Col <> grdVariabiliCols.NuovoValore Then mLandadorApplication.Modificato = True
@@ -284,7 +284,7 @@ Partial Friend Class frmMain
   End Sub
 
   Private Sub grdVariabili_BeforeSort(ByVal sender As Object, ByVal e As SortColEventArgs) Handles grdVariabili.BeforeSort
-    mSortingCol = CType(e.Col, grdVariabiliCols)
+    mSortingCol = e.Col
     With ComparaVariabile.Default
       Select Case mSortingCol
         Case grdVariabiliCols.Name
