@@ -75,7 +75,7 @@ Partial Friend Class frmMain
         msStrumentiOpzioniOPC.Visible = False
 
         'Colonna con OPC sottoscritto nascosta
-        grdVariabili.Cols(11).Visible = False
+        grdVariabili.Cols(grdVariabiliCols.Sottoscritta).Visible = False
 
         'voce uscita senza client attivi
         msStrumentiExitWithNoClient.Visible = False
@@ -413,7 +413,8 @@ Partial Friend Class frmMain
 
     ''' <summary>
     ''' The connections grid is addressed by column name and the variables grid by column index.
-    ''' Reordering the variables columns moves these captions. Column 4 gets no caption here.
+    ''' Reordering the variables columns moves these captions. CurrentRefreshTime gets no
+    ''' caption here.
     ''' </summary>
     Private Sub setGridCaptionName()
 
@@ -428,19 +429,19 @@ Partial Friend Class frmMain
         End With
 
         With grdVariabili
-            .Cols(0).Caption = TestiCommon.Status
-            .Cols(1).Caption = TestiComuni.Nome
-            .Cols(2).Caption = TestiComuni.Valore
-            .Cols(3).Caption = TestiCommon.NuovoValore
+            .Cols(grdVariabiliCols.Status).Caption = TestiCommon.Status
+            .Cols(grdVariabiliCols.Name).Caption = TestiComuni.Nome
+            .Cols(grdVariabiliCols.Valore).Caption = TestiComuni.Valore
+            .Cols(grdVariabiliCols.NuovoValore).Caption = TestiCommon.NuovoValore
 
-            .Cols(5).Caption = TestiCommon.LastReadTime
-            .Cols(6).Caption = TestiComuni.Indirizzo
-            .Cols(7).Caption = TestiComuni.TipoDato
-            .Cols(8).Caption = TestiCommon.Lunghezza
-            .Cols(9).Caption = TestiCommon.Scaled
-            .Cols(10).Caption = TestiComuni.Active
-            .Cols(11).Caption = TestiCommon.Sottoscritto
-            .Cols(12).Caption = TestiComuni.Descrizione
+            .Cols(grdVariabiliCols.LastReadTime).Caption = TestiCommon.LastReadTime
+            .Cols(grdVariabiliCols.Indirizzo).Caption = TestiComuni.Indirizzo
+            .Cols(grdVariabiliCols.TipoDati).Caption = TestiComuni.TipoDato
+            .Cols(grdVariabiliCols.Lunghezza).Caption = TestiCommon.Lunghezza
+            .Cols(grdVariabiliCols.Scalata).Caption = TestiCommon.Scaled
+            .Cols(grdVariabiliCols.Attivo).Caption = TestiComuni.Active
+            .Cols(grdVariabiliCols.Sottoscritta).Caption = TestiCommon.Sottoscritto
+            .Cols(grdVariabiliCols.Description).Caption = TestiComuni.Descrizione
         End With
     End Sub
 
