@@ -282,9 +282,9 @@ Namespace Finestre
                 datatype = CType(System.Enum.Parse(GetType(ProtocolDataType), cols(5).Trim), Integer)
 
                 ' Areas 129 and 130 reject data types 8 to 20 and 30 to 42.
-                If wvar.Tipo = 129 OrElse wvar.Tipo = 130 Then
+                If wvar.Tipo = ProtocolArea.Input OrElse wvar.Tipo = ProtocolArea.Output Then
                     Select Case datatype
-                        Case 8 To 20, 30 To 42
+                        Case ProtocolDataType.TYPE_S5TIME To ProtocolDataType.TYPE_ARRAY_REAL, ProtocolDataType.TYPE_LTIME_OF_DAY To ProtocolDataType.TYPE_ARRAY_LREAL
                             errorStr = String.Concat(TestiComuni.TipoDato, TestiCommon.ImportErrorNotCompatible)
                             Return False
                     End Select
@@ -298,7 +298,7 @@ Namespace Finestre
 
 
             'Controllo del bit.
-            If datatype = 0 Then
+            If datatype = ProtocolDataType.TYPE_BOOL Then
                 If Integer.TryParse(cols(4).Trim(), intI) Then
                     If intI < 0 Then
                         errorStr = ("Bit < 0")
@@ -319,14 +319,14 @@ Namespace Finestre
             ' Length is read only for TYPE_STRING and data types 15 to 20 and 34 to 42. For other
             ' types column 6 is ignored and Length keeps the Variabile default.
             If datatype = ProtocolDataType.TYPE_STRING OrElse _
-               (datatype >= 15 AndAlso datatype <= 20) OrElse _
-               (datatype >= 34 AndAlso datatype <= 42) Then
+               (datatype >= ProtocolDataType.TYPE_ARRAY_BYTE AndAlso datatype <= ProtocolDataType.TYPE_ARRAY_REAL) OrElse _
+               (datatype >= ProtocolDataType.TYPE_WSTRING AndAlso datatype <= ProtocolDataType.TYPE_ARRAY_LREAL) Then
                 If Integer.TryParse(cols(6).Trim(), intI) Then
                     If intI < 1 Then
                         errorStr = String.Concat(TestiCommon.Lunghezza, " < 1")
                         Return False
-                    ElseIf intI > 254 Then
-                        errorStr = String.Concat(TestiCommon.Lunghezza, " > ", 254)
+                    ElseIf intI > Variabile.MaxStringLenght Then
+                        errorStr = String.Concat(TestiCommon.Lunghezza, " > ", Variabile.MaxStringLenght)
                         Return False
                     End If
                     wvar.Length = intI
@@ -339,11 +339,11 @@ Namespace Finestre
             'Controllo del  il refresh time.
             If cols.Length >= 8 Then
                 If Integer.TryParse(cols(7).Trim(), intI) Then
-                    If intI < 0 Then
-                        errorStr = String.Concat("RefreshTime < ", 0)
+                    If intI < Variabile.RefreshTimeMin Then
+                        errorStr = String.Concat("RefreshTime < ", Variabile.RefreshTimeMin)
                         Return False
-                    ElseIf intI > 604800000 Then
-                        errorStr = String.Concat("RefreshTime > ", 604800000)
+                    ElseIf intI > Variabile.RefreshTimeMax Then
+                        errorStr = String.Concat("RefreshTime > ", Variabile.RefreshTimeMax)
                         Return False
                     End If
                     wvar.RefreshTime = intI
