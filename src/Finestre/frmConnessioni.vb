@@ -109,26 +109,26 @@ Friend Class frmConnessioni
     End Sub
 
     Private Sub init()
-        txtRemotePort.AddMinMaxToToolTip(TT, 1, 65535)
-        txtRemotePort2.AddMinMaxToToolTip(TT, 1, 65535)
-        txtMaxByteData.AddMinMaxToToolTip(TT, 2, 212)
-        txtWatchTime.AddMinMaxToToolTip(TT, 1, 600)
-        txtDelay.AddMinMaxToToolTip(TT, 0, 1000)
-        txtTimeout.AddMinMaxToToolTip(TT, 0, 32 * 1000)
+        txtRemotePort.AddMinMaxToToolTip(TT, Connessione.PortaRemotaMin, Connessione.PortaRemotaMax)
+        txtRemotePort2.AddMinMaxToToolTip(TT, Connessione.PortaRemotaMin, Connessione.PortaRemotaMax)
+        txtMaxByteData.AddMinMaxToToolTip(TT, Connessione.MaxByteDataMin, Connessione.MaxByteDataMax)
+        txtWatchTime.AddMinMaxToToolTip(TT, Connessione.WatchTimeMin, Connessione.WatchTimeMax)
+        txtDelay.AddMinMaxToToolTip(TT, Connessione.DelayMin, Connessione.DelayMax)
+        txtTimeout.AddMinMaxToToolTip(TT, Connessione.TimeoutMin, Connessione.TimeoutMax)
         ' Refresh time is in milliseconds, up to one week: 7 * 24 * 60 * 60 * 1000 = 604,800,000,
         ' within Integer.
         txtRefreshTime.AddMinMaxToToolTip(TT, 0, 7 * 24 * 60 * 60 * 1000)
 
         ' These limits also bound the TSAP byte computed in updateTSAP.
-        txtRack.Minimum = 0
-        txtRack.Maximum = 7
-        txtSlot.Minimum = 0
-        txtSlot.Maximum = 31
+        txtRack.Minimum = Connessione.RackMin
+        txtRack.Maximum = Connessione.RackMax
+        txtSlot.Minimum = Connessione.SlotMin
+        txtSlot.Maximum = Connessione.SlotMax
 
-        txtRack2.Minimum = 0
-        txtRack2.Maximum = 7
-        txtSlot2.Minimum = 0
-        txtSlot2.Maximum = 31
+        txtRack2.Minimum = Connessione.RackMin
+        txtRack2.Maximum = Connessione.RackMax
+        txtSlot2.Minimum = Connessione.SlotMin
+        txtSlot2.Maximum = Connessione.SlotMax
 
         NavigationBar.PerformScroll = AddressOf performScroll
 
