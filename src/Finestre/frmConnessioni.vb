@@ -146,7 +146,7 @@ Friend Class frmConnessioni
         rendering()
 
         ' The item order is the stored value: CpuType is saved as SelectedIndex, and the handlers
-        ' test 1, 2 and 3, so reordering or inserting items changes the meaning of saved
+        ' compare it with CpuTypes, so reordering or inserting items changes the meaning of saved
         ' connections.
         With cmbCpuType.Items
             .Add("S7 300/400")
@@ -408,14 +408,14 @@ Friend Class frmConnessioni
             txtTimeout.ValueChanged, txtMaxByteData.ValueChanged, chkEnableRefreshTime.CheckedChanged, txtRefreshTime.ValueChanged
         ' Any change to these controls, description included, rewrites all eight TSAP fields from
         ' the CPU type, rack and slot; Logo! keeps the TSAP values entered or loaded.
-        If cmbCpuType.SelectedIndex <> 3 Then updateTSAP()
+        If cmbCpuType.SelectedIndex <> CpuTypes.Logo Then updateTSAP()
         modifica(True)
     End Sub
 
     Private Sub cmbCpuType_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbCpuType.SelectedIndexChanged
         ' S7 1200/1500 always uses slot 1; leaving that type moves a slot of 1 back to the default
         ' 2.
-        If cmbCpuType.SelectedIndex = 1 Then 'S1500
+        If cmbCpuType.SelectedIndex = CpuTypes.S7_1200 Then
             txtSlot.Value = 1
             txtSlot2.Value = 1
         Else
@@ -424,13 +424,13 @@ Friend Class frmConnessioni
         End If
         ' S7 200 (2) and Logo! (3) disable rack and slot for both primary and backup; the TSAP
         ' fields are enabled only for Logo!.
-        txtSlot.Enabled = Not cmbCpuType.SelectedIndex = 2 AndAlso Not cmbCpuType.SelectedIndex = 3
+        txtSlot.Enabled = Not cmbCpuType.SelectedIndex = CpuTypes.S7_200 AndAlso Not cmbCpuType.SelectedIndex = CpuTypes.Logo
         txtRack.Enabled = txtSlot.Enabled
         txtSlot2.Enabled = txtSlot.Enabled
         txtRack2.Enabled = txtSlot.Enabled
 
         '300/400, S7200, LOGO
-        txtLocalTSAPlo.Enabled = cmbCpuType.SelectedIndex = 3
+        txtLocalTSAPlo.Enabled = cmbCpuType.SelectedIndex = CpuTypes.Logo
         txtLocalTSAPhi.Enabled = txtLocalTSAPlo.Enabled
         txtRemoteTSAPhi.Enabled = txtLocalTSAPlo.Enabled
         txtRemoteTSAPlo.Enabled = txtLocalTSAPlo.Enabled
@@ -451,7 +451,7 @@ Friend Class frmConnessioni
     Private Sub updateTSAP()
         ' S7 200 writes the same fixed pair into every TSAP field; Logo! and the other types use 2
         ' and 0 except the rack/slot-derived remote byte.
-        If cmbCpuType.SelectedIndex = 2 Then 'S7200
+        If cmbCpuType.SelectedIndex = CpuTypes.S7_200 Then
             txtLocalTSAPlo.Value = 77
             txtLocalTSAPhi.Value = 87
             txtRemoteTSAPlo.Value = 77
@@ -460,7 +460,7 @@ Friend Class frmConnessioni
             txtLocalTSAP2hi.Value = 87
             txtRemoteTSAP2lo.Value = 77
             txtRemoteTSAP2hi.Value = 87
-        ElseIf cmbCpuType.SelectedIndex = 3 Then 'LOGO
+        ElseIf cmbCpuType.SelectedIndex = CpuTypes.Logo Then
             txtLocalTSAPlo.Value = 2
             txtLocalTSAPhi.Value = 0
             txtRemoteTSAPlo.Value = 2
