@@ -317,7 +317,9 @@ Friend Class frmVariabili
                 Me.lblBitString.Visible = True
                 Me.lblBitString.Text = "Bit"
             ' These type IDs use a length instead of a bit.
-            Case 11, 15, 16, 17, 18, 19, 20, 34, 35, 36, 37, 38, 39, 40, 41, 42
+            Case Landador.Driver.ProtocolDataType.TYPE_STRING, _
+                 Landador.Driver.ProtocolDataType.TYPE_ARRAY_BYTE To Landador.Driver.ProtocolDataType.TYPE_ARRAY_REAL, _
+                 Landador.Driver.ProtocolDataType.TYPE_WSTRING To Landador.Driver.ProtocolDataType.TYPE_ARRAY_LREAL
                 Me.cmbBit.SelectedIndex = -1
                 Me.cmbBit.Visible = False
                 Me.txtLength.Visible = True

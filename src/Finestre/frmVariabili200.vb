@@ -99,8 +99,7 @@ Friend Class frmVariabili200
     End Sub
 
     Private Sub init()
-        ' The upper limit 604800000 equals 7 × 24 × 3600 × 1000.
-        txtRefreshTime.AddMinMaxToToolTip(TT, 0, 604800000)
+        txtRefreshTime.AddMinMaxToToolTip(TT, Variabile.RefreshTimeMin, Variabile.RefreshTimeMax)
         NavigationBar.PerformScroll = AddressOf performScroll
     End Sub
 
@@ -187,10 +186,10 @@ Friend Class frmVariabili200
             Return str
         End If
         Dim tipoDato As ProtocolDataType = CType(mTipoDato.IDTipoDati, ProtocolDataType)
-        ' Data type 0 is the bit type shown with cmbBit. The result has the form area, data type
-        ' text, address and ".bit", and only area 132 adds the data type text here.
-        If tipoDato = 0 Then
-            If mArea = 132 Then
+        ' TYPE_BOOL is the bit type shown with cmbBit. The result has the form area, data type
+        ' text, address and ".bit", and only the DataBlock area adds the data type text here.
+        If tipoDato = ProtocolDataType.TYPE_BOOL Then
+            If mArea = ProtocolArea.DataBlock Then
                 str += DriverProtocollo.ProtocolDataTypeToString(tipoDato)
             End If
             str += " " + CStr(txtIndirizzo.Value)
@@ -239,7 +238,7 @@ Friend Class frmVariabili200
         If cmbTipoDati.SelectedValue Is Nothing Then Return
         ' The row is used without a null check, so a row must exist for every data type offered in
         ' cmbTipoDati for this area.
-        mTipoDato = mLandadorApplication.Config.Definition.TipoDati.FindByIDTipoDatiIDAreaIDTipoPLC(CInt(cmbTipoDati.SelectedValue), mArea, 2)
+        mTipoDato = mLandadorApplication.Config.Definition.TipoDati.FindByIDTipoDatiIDAreaIDTipoPLC(CInt(cmbTipoDati.SelectedValue), mArea, CpuTypes.S7_200)
         txtIndirizzo.Minimum = mTipoDato.MinAddress
         txtIndirizzo.Maximum = mTipoDato.MaxAddress
         TT.SetToolTip(txtIndirizzo, ValAmmessi + CStr(mTipoDato.MinAddress) + "-" + CStr(mTipoDato.MaxAddress))
@@ -270,7 +269,7 @@ Friend Class frmVariabili200
     Private Sub checkBitString()
         ' Gestione visibilita controlli
         Select Case mTipoDato.IDTipoDati
-            Case 0
+            Case ProtocolDataType.TYPE_BOOL
                 cmbBit.SelectedIndex = 0
                 cmbBit.Visible = True
                 txtLength.Visible = False
@@ -278,7 +277,8 @@ Friend Class frmVariabili200
                 lblBitString.Text = "Bit"
             ' These data type IDs take a length instead of a bit. Bit becomes -1, which getNewVar
             ' stores as is.
-            Case 11, 15 To 20, 34 To 42
+            Case ProtocolDataType.TYPE_STRING, ProtocolDataType.TYPE_ARRAY_BYTE To ProtocolDataType.TYPE_ARRAY_REAL, _
+                 ProtocolDataType.TYPE_WSTRING To ProtocolDataType.TYPE_ARRAY_LREAL
                 cmbBit.SelectedIndex = -1
                 cmbBit.Visible = False
                 txtLength.Visible = True
