@@ -108,25 +108,25 @@ Namespace Finestre
             ' import back into the same columns.
             For Each var As Variabile In conn.Variabili
                 sBuilder.Append(var.Name)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 ' Enum names are written, rather than numbers, so Enum.Parse on import reads them
                 ' back.
                 sBuilder.Append(CType(var.Tipo, ProtocolArea).ToString)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.DataBlock)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.Indirizzo)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.Bit)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(CType(var.TipoDati, ProtocolDataType).ToString)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.LengthToString)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.RefreshTime)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.Attivo)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.AppendLine(var.Description)
             Next var
 
@@ -155,10 +155,10 @@ Namespace Finestre
                 Return
             End If
 
-            Dim fieldNum As Integer = IMP_EXP_INTESTAZIONE.Split(New String() {";"}, StringSplitOptions.None).Length
+            Dim fieldNum As Integer = IMP_EXP_INTESTAZIONE.Split(New String() {IMP_EXP_SEP}, StringSplitOptions.None).Length
 
             For i As Integer = 1 To lines.Length - 1
-                Dim cols As String() = lines(i).Trim.Split(New String() {";"}, StringSplitOptions.None)
+                Dim cols As String() = lines(i).Trim.Split(New String() {IMP_EXP_SEP}, StringSplitOptions.None)
 
                 ' Columns 0 to 6 are required. RefreshTime, Active and Description may be missing,
                 ' and tryGetVarFromRow fills in defaults for them.
