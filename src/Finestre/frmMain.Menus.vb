@@ -313,7 +313,7 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
 
 
 #End Region
-#Region " Sql "
+#Region " Esci "
 
     Private Sub msFileEsci_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msFileEsci.Click, cmNiEsci.Click
         ' The tray menu's exit goes through the same Close as the File menu.

@@ -17,7 +17,7 @@ Partial Friend Class frmMain
   Inherits System.Windows.Forms.Form
   Implements ILandadorFormMain
 
-#Region " Windows Form Designer generated code "
+#Region " Start/Stop "
   Private Sub msStart_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStart.Click
     System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
     With mLandadorApplication
