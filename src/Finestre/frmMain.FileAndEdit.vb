@@ -582,8 +582,8 @@ Namespace Finestre
                         Dim conn As Connessione = DirectCast(n.Parent, NodoConnessione).Connessione
                         Dim vars As IList(Of Variabile) = conn.Variables(n.Name)
 
-                        For Each vAns As Variabile In vars
-                            conn.Variabili.Remove(vAns)
+                        For Each v As Variabile In vars
+                            conn.Variabili.Remove(v)
                         Next
 
                         DirectCast(TV.SelectedNode.Parent, NodoConnessione).UpdateSubNodes()
@@ -695,7 +695,7 @@ Namespace Finestre
 
                 Case "Variabile"
                     Dim conn As Connessione
-                    Dim wasSelected As Variabile = Nothing
+                    Dim pasted As Variabile = Nothing
 
                     If IsNodoConnessione(TV.SelectedNode) Then
                         conn = DirectCast(TV.SelectedNode, NodoConnessione).Connessione
@@ -707,10 +707,10 @@ Namespace Finestre
 
                     For Each var As Variabile In mAppunti
                         ' Each pasted variable is a fresh clone with a name made unique within the
-                        ' target connection. wasSelected ends up holding the last one pasted.
-                        wasSelected = var.DeepClone
-                        wasSelected.Name = conn.GetUniqueVarName(wasSelected.Name)
-                        conn.Variabili.Add(wasSelected)
+                        ' target connection. pasted ends up holding the last one pasted.
+                        pasted = var.DeepClone
+                        pasted.Name = conn.GetUniqueVarName(pasted.Name)
+                        conn.Variabili.Add(pasted)
                     Next var
 
                     AggiornaGrids()
@@ -719,7 +719,7 @@ Namespace Finestre
 
                         ' Index -1 means the variable was not found in the list. The +1 skips the
                         ' grid's header row.
-                        If wasSelected IsNot Nothing AndAlso wasSelected.Index <> -1 Then GridSelection(wasSelected.Index + 1)
+                        If pasted IsNot Nothing AndAlso pasted.Index <> -1 Then GridSelection(pasted.Index + 1)
 
                     Catch ex As Exception
 
