@@ -108,25 +108,25 @@ Namespace Finestre
             ' import back into the same columns.
             For Each var As Variabile In conn.Variabili
                 sBuilder.Append(var.Name)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 ' Enum names are written, rather than numbers, so Enum.Parse on import reads them
                 ' back.
                 sBuilder.Append(CType(var.Tipo, ProtocolArea).ToString)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.DataBlock)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.Indirizzo)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.Bit)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(CType(var.TipoDati, ProtocolDataType).ToString)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.LengthToString)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.RefreshTime)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.Append(var.Attivo)
-                sBuilder.Append(";")
+                sBuilder.Append(IMP_EXP_SEP)
                 sBuilder.AppendLine(var.Description)
             Next var
 
@@ -155,10 +155,10 @@ Namespace Finestre
                 Return
             End If
 
-            Dim fieldNum As Integer = IMP_EXP_INTESTAZIONE.Split(New String() {";"}, StringSplitOptions.None).Length
+            Dim fieldNum As Integer = IMP_EXP_INTESTAZIONE.Split(New String() {IMP_EXP_SEP}, StringSplitOptions.None).Length
 
             For i As Integer = 1 To lines.Length - 1
-                Dim cols As String() = lines(i).Trim.Split(New String() {";"}, StringSplitOptions.None)
+                Dim cols As String() = lines(i).Trim.Split(New String() {IMP_EXP_SEP}, StringSplitOptions.None)
 
                 ' Columns 0 to 6 are required. RefreshTime, Active and Description may be missing,
                 ' and tryGetVarFromRow fills in defaults for them.
@@ -234,7 +234,7 @@ Namespace Finestre
 
             'Controllo del type.
             Dim type As ProtocolArea
-            Dim doubleB As UShort
+            Dim numeroDB As UShort
             Dim intI As Integer
             Dim datatype As ProtocolDataType
             Try
@@ -248,15 +248,15 @@ Namespace Finestre
             wvar.Tipo = type
 
             'Controllo del DBNumber per i DB
-            If UInt16.TryParse(cols(2).Trim, doubleB) Then
-                If doubleB < 1 Then
+            If UInt16.TryParse(cols(2).Trim, numeroDB) Then
+                If numeroDB < 1 Then
                     errorStr = ("DB < 1")
                     Return False
-                ElseIf doubleB > 65536 Then
+                ElseIf numeroDB > 65536 Then
                     errorStr = ("DB > 65536")
                     Return False
                 End If
-                wvar.DataBlock = doubleB
+                wvar.DataBlock = numeroDB
             Else
                 errorStr = String.Concat("DataBlock", TestiCommon.ImportErrorIntValue)
                 Return False
@@ -282,9 +282,9 @@ Namespace Finestre
                 datatype = CType(System.Enum.Parse(GetType(ProtocolDataType), cols(5).Trim), Integer)
 
                 ' Areas 129 and 130 reject data types 8 to 20 and 30 to 42.
-                If wvar.Tipo = 129 OrElse wvar.Tipo = 130 Then
+                If wvar.Tipo = ProtocolArea.Input OrElse wvar.Tipo = ProtocolArea.Output Then
                     Select Case datatype
-                        Case 8 To 20, 30 To 42
+                        Case ProtocolDataType.TYPE_S5TIME To ProtocolDataType.TYPE_ARRAY_REAL, ProtocolDataType.TYPE_LTIME_OF_DAY To ProtocolDataType.TYPE_ARRAY_LREAL
                             errorStr = String.Concat(TestiComuni.TipoDato, TestiCommon.ImportErrorNotCompatible)
                             Return False
                     End Select
@@ -298,7 +298,7 @@ Namespace Finestre
 
 
             'Controllo del bit.
-            If datatype = 0 Then
+            If datatype = ProtocolDataType.TYPE_BOOL Then
                 If Integer.TryParse(cols(4).Trim(), intI) Then
                     If intI < 0 Then
                         errorStr = ("Bit < 0")
@@ -319,14 +319,14 @@ Namespace Finestre
             ' Length is read only for TYPE_STRING and data types 15 to 20 and 34 to 42. For other
             ' types column 6 is ignored and Length keeps the Variabile default.
             If datatype = ProtocolDataType.TYPE_STRING OrElse _
-               (datatype >= 15 AndAlso datatype <= 20) OrElse _
-               (datatype >= 34 AndAlso datatype <= 42) Then
+               (datatype >= ProtocolDataType.TYPE_ARRAY_BYTE AndAlso datatype <= ProtocolDataType.TYPE_ARRAY_REAL) OrElse _
+               (datatype >= ProtocolDataType.TYPE_WSTRING AndAlso datatype <= ProtocolDataType.TYPE_ARRAY_LREAL) Then
                 If Integer.TryParse(cols(6).Trim(), intI) Then
                     If intI < 1 Then
                         errorStr = String.Concat(TestiCommon.Lunghezza, " < 1")
                         Return False
-                    ElseIf intI > 254 Then
-                        errorStr = String.Concat(TestiCommon.Lunghezza, " > ", 254)
+                    ElseIf intI > Variabile.MaxStringLenght Then
+                        errorStr = String.Concat(TestiCommon.Lunghezza, " > ", Variabile.MaxStringLenght)
                         Return False
                     End If
                     wvar.Length = intI
@@ -339,11 +339,11 @@ Namespace Finestre
             'Controllo del  il refresh time.
             If cols.Length >= 8 Then
                 If Integer.TryParse(cols(7).Trim(), intI) Then
-                    If intI < 0 Then
-                        errorStr = String.Concat("RefreshTime < ", 0)
+                    If intI < Variabile.RefreshTimeMin Then
+                        errorStr = String.Concat("RefreshTime < ", Variabile.RefreshTimeMin)
                         Return False
-                    ElseIf intI > 604800000 Then
-                        errorStr = String.Concat("RefreshTime > ", 604800000)
+                    ElseIf intI > Variabile.RefreshTimeMax Then
+                        errorStr = String.Concat("RefreshTime > ", Variabile.RefreshTimeMax)
                         Return False
                     End If
                     wvar.RefreshTime = intI
@@ -582,8 +582,8 @@ Namespace Finestre
                         Dim conn As Connessione = DirectCast(n.Parent, NodoConnessione).Connessione
                         Dim vars As IList(Of Variabile) = conn.Variables(n.Name)
 
-                        For Each vAns As Variabile In vars
-                            conn.Variabili.Remove(vAns)
+                        For Each v As Variabile In vars
+                            conn.Variabili.Remove(v)
                         Next
 
                         DirectCast(TV.SelectedNode.Parent, NodoConnessione).UpdateSubNodes()
@@ -695,7 +695,7 @@ Namespace Finestre
 
                 Case "Variabile"
                     Dim conn As Connessione
-                    Dim wasSelected As Variabile = Nothing
+                    Dim pasted As Variabile = Nothing
 
                     If IsNodoConnessione(TV.SelectedNode) Then
                         conn = DirectCast(TV.SelectedNode, NodoConnessione).Connessione
@@ -707,10 +707,10 @@ Namespace Finestre
 
                     For Each var As Variabile In mAppunti
                         ' Each pasted variable is a fresh clone with a name made unique within the
-                        ' target connection. wasSelected ends up holding the last one pasted.
-                        wasSelected = var.DeepClone
-                        wasSelected.Name = conn.GetUniqueVarName(wasSelected.Name)
-                        conn.Variabili.Add(wasSelected)
+                        ' target connection. pasted ends up holding the last one pasted.
+                        pasted = var.DeepClone
+                        pasted.Name = conn.GetUniqueVarName(pasted.Name)
+                        conn.Variabili.Add(pasted)
                     Next var
 
                     AggiornaGrids()
@@ -719,7 +719,7 @@ Namespace Finestre
 
                         ' Index -1 means the variable was not found in the list. The +1 skips the
                         ' grid's header row.
-                        If wasSelected IsNot Nothing AndAlso wasSelected.Index <> -1 Then GridSelection(wasSelected.Index + 1)
+                        If pasted IsNot Nothing AndAlso pasted.Index <> -1 Then GridSelection(pasted.Index + 1)
 
                     Catch ex As Exception
 

@@ -43,11 +43,11 @@ Partial Friend Class frmMain
         grdConnessioni.Dock = DockStyle.Fill
 
         'Maggiorazione altezza riga griglie
-        Dim MagstiH As Integer = CInt(grdVariabili.Rows(0).HeightDisplay * 1.2)
+        Dim altezzaIntestazione As Integer = CInt(grdVariabili.Rows(0).HeightDisplay * 1.2)
         ' The header row is made 20% taller, measured on grdVariabili and applied to both grids so
         ' they match: 20 px becomes 24, and 21 px becomes 25 because CInt rounds 25.2.
-        grdVariabili.Rows(0).HeightDisplay = MagstiH
-        grdConnessioni.Rows(0).HeightDisplay = MagstiH
+        grdVariabili.Rows(0).HeightDisplay = altezzaIntestazione
+        grdConnessioni.Rows(0).HeightDisplay = altezzaIntestazione
         ' The image list keys must equal the enum names given by ToString. ImageList returns
         ' Nothing for a missing key, which would leave that state without an image.
         mImgVariableMap.Add(Driver.StatoEnum.Disconnesso, MyImageList1.ImageList.Images(Driver.StatoEnum.Disconnesso.ToString))
@@ -75,7 +75,7 @@ Partial Friend Class frmMain
         msStrumentiOpzioniOPC.Visible = False
 
         'Colonna con OPC sottoscritto nascosta
-        grdVariabili.Cols(11).Visible = False
+        grdVariabili.Cols(grdVariabiliCols.Sottoscritta).Visible = False
 
         'voce uscita senza client attivi
         msStrumentiExitWithNoClient.Visible = False
@@ -413,7 +413,8 @@ Partial Friend Class frmMain
 
     ''' <summary>
     ''' The connections grid is addressed by column name and the variables grid by column index.
-    ''' Reordering the variables columns moves these captions. Column 4 gets no caption here.
+    ''' Reordering the variables columns moves these captions. CurrentRefreshTime gets no
+    ''' caption here.
     ''' </summary>
     Private Sub setGridCaptionName()
 
@@ -428,19 +429,19 @@ Partial Friend Class frmMain
         End With
 
         With grdVariabili
-            .Cols(0).Caption = TestiCommon.Status
-            .Cols(1).Caption = TestiComuni.Nome
-            .Cols(2).Caption = TestiComuni.Valore
-            .Cols(3).Caption = TestiCommon.NuovoValore
+            .Cols(grdVariabiliCols.Status).Caption = TestiCommon.Status
+            .Cols(grdVariabiliCols.Name).Caption = TestiComuni.Nome
+            .Cols(grdVariabiliCols.Valore).Caption = TestiComuni.Valore
+            .Cols(grdVariabiliCols.NuovoValore).Caption = TestiCommon.NuovoValore
 
-            .Cols(5).Caption = TestiCommon.LastReadTime
-            .Cols(6).Caption = TestiComuni.Indirizzo
-            .Cols(7).Caption = TestiComuni.TipoDato
-            .Cols(8).Caption = TestiCommon.Lunghezza
-            .Cols(9).Caption = TestiCommon.Scaled
-            .Cols(10).Caption = TestiComuni.Active
-            .Cols(11).Caption = TestiCommon.Sottoscritto
-            .Cols(12).Caption = TestiComuni.Descrizione
+            .Cols(grdVariabiliCols.LastReadTime).Caption = TestiCommon.LastReadTime
+            .Cols(grdVariabiliCols.Indirizzo).Caption = TestiComuni.Indirizzo
+            .Cols(grdVariabiliCols.TipoDati).Caption = TestiComuni.TipoDato
+            .Cols(grdVariabiliCols.Lunghezza).Caption = TestiCommon.Lunghezza
+            .Cols(grdVariabiliCols.Scalata).Caption = TestiCommon.Scaled
+            .Cols(grdVariabiliCols.Attivo).Caption = TestiComuni.Active
+            .Cols(grdVariabiliCols.Sottoscritta).Caption = TestiCommon.Sottoscritto
+            .Cols(grdVariabiliCols.Description).Caption = TestiComuni.Descrizione
         End With
     End Sub
 
@@ -498,12 +499,12 @@ Partial Friend Class frmMain
         If (mLandadorApplication.Setting.SettingsFinestraMBSlave IsNot Nothing) Then
             f.Impostazioni = mLandadorApplication.Setting.SettingsFinestraMBSlave
         End If
-        Dim estadd As Boolean = (f.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK)
+        Dim esito As Boolean = (f.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK)
         mLandadorApplication.Setting.SettingsFinestraMBSlave = f.Impostazioni
 
         f.Dispose()
 
-        If estadd Then
+        If esito Then
             msAddMapping.PerformClick()
         End If
     End Sub
@@ -579,7 +580,7 @@ Partial Friend Class frmMain
         Return CType(grdVariabili.Rows(row).DataSource, Driver.Variabile)
     End Function
 
-    Private Function getS7ValExtension() As String
+    Private Function getS7ValExtensionFilter() As String
         Dim ext As String = "S7val"
         ' For example, this gives "File S7val (*.S7val)|*.S7val".
         Return "File {0} (*.{0})|*.{0}".FormatWith(ext)
@@ -589,7 +590,7 @@ Partial Friend Class frmMain
         Dim nodoConnessione As NodoConnessione = getSelectedNodeConnessione()
         If nodoConnessione IsNot Nothing Then
             Dim dialog As New SaveFileDialog With {
-                .Filter = getS7ValExtension(),
+                .Filter = getS7ValExtensionFilter(),
                 .FilterIndex = 1,
                 .RestoreDirectory = True
             }
@@ -682,7 +683,7 @@ Partial Friend Class frmMain
 
     Private Sub btnCaricaValori_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCaricaValori.Click
         Dim dialog As New OpenFileDialog With {
-            .Filter = getS7ValExtension(),
+            .Filter = getS7ValExtensionFilter(),
             .Multiselect = False,
             .CheckFileExists = True,
             .FilterIndex = 1,

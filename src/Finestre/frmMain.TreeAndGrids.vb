@@ -17,7 +17,7 @@ Partial Friend Class frmMain
   Inherits System.Windows.Forms.Form
   Implements ILandadorFormMain
 
-#Region " Windows Form Designer generated code "
+#Region " Start/Stop "
   Private Sub msStart_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStart.Click
     System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
     With mLandadorApplication
@@ -157,15 +157,15 @@ Partial Friend Class frmMain
       Me.grdVariabili.Cols(grdVariabiliCols.TipoDati).AllowEditing = Not mLandadorApplication.DriverAvviato
       Me.grdVariabili.Cols(grdVariabiliCols.Name).Style.BackColor = colorBackground
       If mLandadorApplication.DriverAvviato Then
-        Me.grdConnessioni.Cols(grdSubnodesCols.driver).Style.BackColor = colorFixedBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.num).Style.BackColor = colorFixedBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.contr).Style.BackColor = colorFixedBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.Name).Style.BackColor = colorFixedBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.HostRemoto).Style.BackColor = colorFixedBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.PortaRemota).Style.BackColor = colorFixedBackground
         Me.grdVariabili.Cols(grdVariabiliCols.Scalata).Style.BackColor = colorFixedBackground
         Me.grdVariabili.Cols(grdVariabiliCols.TipoDati).Style.BackColor = colorFixedBackground
       Else
-        Me.grdConnessioni.Cols(grdSubnodesCols.driver).Style.BackColor = colorBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.num).Style.BackColor = colorBackground
-        Me.grdConnessioni.Cols(grdSubnodesCols.contr).Style.BackColor = colorBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.Name).Style.BackColor = colorBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.HostRemoto).Style.BackColor = colorBackground
+        Me.grdConnessioni.Cols(grdConnessioniCols.PortaRemota).Style.BackColor = colorBackground
         Me.grdVariabili.Cols(grdVariabiliCols.Scalata).Style.BackColor = colorBackground
         Me.grdVariabili.Cols(grdVariabiliCols.TipoDati).Style.BackColor = colorBackground
       End If
@@ -227,7 +227,7 @@ Partial Friend Class frmMain
 #End Region
 
   Private Sub grd_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles grdVariabili.AfterEdit, grdConnessioni.AfterEdit
-    If CType(sender, C1FlexGrid) Is Me.grdVariabili Then
+    If sender Is Me.grdVariabili Then
       ' Editing the NuovoValore column writes a value to the device, not the configuration, so it
       ' does not mark the project as modified.
       If e.Col <> grdVariabiliCols.NuovoValore Then mLandadorApplication.Modificato = True
@@ -284,7 +284,7 @@ Partial Friend Class frmMain
   End Sub
 
   Private Sub grdVariabili_BeforeSort(ByVal sender As Object, ByVal e As SortColEventArgs) Handles grdVariabili.BeforeSort
-    mSortingCol = CType(e.Col, grdVariabiliCols)
+    mSortingCol = e.Col
     With ComparaVariabile.Default
       Select Case mSortingCol
         Case grdVariabiliCols.Name
@@ -379,7 +379,7 @@ Partial Friend Class frmMain
   End Sub
 
 #Region "Timer"
-  Private q As Date
+  Private mLastGridRefresh As Date
   Public Sub VariablesUpdate(ByVal nodoConnessione As NodoConnessione)
     'Non faccio la update se sto ridimensionando una colonna
     If mIsColumnResizing Then Exit Sub
@@ -388,15 +388,15 @@ Partial Friend Class frmMain
     ' Only updates for the selected connection, or for one of its area nodes, refresh the grid.
     If nodo Is Nothing OrElse (nodo IsNot nodoConnessione AndAlso nodo.Parent IsNot nodoConnessione) Then Exit Sub
 
-    Dim q2 As Date = Now
+    Dim adesso As Date = Now
     ' Throttle: the grid rebinds only when more than 400 ms have passed since the last refresh.
     ' With updates arriving every 150 ms, only about every third one redraws.
-    If (q2 - q).TotalMilliseconds > 400 Then
+    If (adesso - mLastGridRefresh).TotalMilliseconds > 400 Then
       Me.bsVariabile.ResetBindings(False)
 
       ' The sort glyph is set again from the comparer after each rebind.
       Me.gridShowSort()
-      q = q2
+      mLastGridRefresh = adesso
     End If
   End Sub
 

@@ -141,10 +141,10 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
         If Me.WindowState = FormWindowState.Normal Then
             ' Only the Normal state updates the stored size and position, so a maximized size is
             ' never saved as the restore size.
-            If Me.Left <> -32000 Then mLeft2 = Me.Left
-            If Me.Top <> -32000 Then mTop2 = Me.Top
-            mWidth2 = Me.Width
-            mHeight2 = Me.Height
+            If Me.Left <> -32000 Then mNormalLeft = Me.Left
+            If Me.Top <> -32000 Then mNormalTop = Me.Top
+            mNormalWidth = Me.Width
+            mNormalHeight = Me.Height
         End If
         If Me.WindowState = FormWindowState.Minimized Then
             ' Minimizing hides the window to the tray icon.
@@ -298,7 +298,7 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
         ' The window's TopMost always follows the menu check mark.
         Me.TopMost = msStrumentiTopMost.Checked
     End Sub
-    Private Sub msStrumentiXX_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStrumentiInglese.Click, msStrumentiItaliano.Click
+    Private Sub msStrumentiLingua_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msStrumentiInglese.Click, msStrumentiItaliano.Click
         ' Captured before the language change and applied again afterwards.
         Dim impF As Landador.ImpostazioniFinestra = Impostazioni
         If sender Is msStrumentiItaliano Then
@@ -313,7 +313,7 @@ Partial Friend Class frmMain : Inherits System.Windows.Forms.Form : Implements I
 
 
 #End Region
-#Region " Sql "
+#Region " Esci "
 
     Private Sub msFileEsci_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles msFileEsci.Click, cmNiEsci.Click
         ' The tray menu's exit goes through the same Close as the File menu.
