@@ -2220,7 +2220,7 @@ Namespace Driver
 
             ' S7-200 and Logo share the type table entry 2.
             If IsS7200Type Then
-                tipoCpu = 2
+                tipoCpu = CpuTypes.S7_200
             Else
                 tipoCpu = CpuType
             End If

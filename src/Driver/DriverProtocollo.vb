@@ -574,7 +574,7 @@ Module DriverProtocollo
                             ' days), is ignored without error, and the 1000 ms default stays.
                             If Not String.IsNullOrEmpty(sRefreshTime) Then
                                 Dim refreshTime As Integer = 1000
-                                If Integer.TryParse(sRefreshTime, refreshTime) AndAlso refreshTime >= 0 AndAlso refreshTime <= 604800000 Then
+                                If Integer.TryParse(sRefreshTime, refreshTime) AndAlso refreshTime >= Variabile.RefreshTimeMin AndAlso refreshTime <= Variabile.RefreshTimeMax Then
                                     var.RefreshTime = refreshTime
                                 End If
                             End If

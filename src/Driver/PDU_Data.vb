@@ -10,7 +10,7 @@ Friend Class PDU_Data
     ''' &amp;HFF is what ErrorCodeToString reports as no error, so a new item starts without an
     ''' error.
     ''' </summary>
-    Private mErrorCode As Byte = &HFF
+    Private mErrorCode As Byte = PDU_DataErrorCodes.NoError
     Private mDataKinds As Byte
     Private mLength As UShort
     Private mData As Byte()
@@ -99,7 +99,7 @@ Friend Class PDU_Data
     ReadOnly Property ErrorCodeToString As String
         Get
             Select Case mErrorCode
-                Case &HFF : Return "No Error"
+                Case PDU_DataErrorCodes.NoError : Return "No Error"
                 Case Else : Return "Data Error: " & mErrorCode
             End Select
         End Get

@@ -95,7 +95,7 @@ Namespace Driver
 
             ' The checks run in this order: parse failure, PDU error code, sequence number,
             ' missing parameter. Each one goes through OnError, which clears mLastStep.
-            If response.ErrorCode <> 0 Then
+            If response.ErrorCode <> PDU_ErrorCodes.NoError Then
                 OnError(UtilityPDU.PDU_ErrorCodesToString(response.ErrorCode))
                 Return
             End If
@@ -123,7 +123,7 @@ Namespace Driver
                     End If
                     ' Any other item return code is an item-level failure and is reported through
                     ' ErrorResponseCallback, not ErrorCallback.
-                    If response.Data.ErrorCode <> 255 Then 'See If the data return
+                    If response.Data.ErrorCode <> PDU_DataErrorCodes.NoError Then 'See If the data return
                         OnErrorResponse(getErrorString(response.Data.ErrorCode))
                         Return
                     End If
@@ -133,7 +133,7 @@ Namespace Driver
                         OnError(Risorse.TestiS7.PDU_BadType.FormatWith(UtilityPDU.PDU_ParameterCodeToString(PDU_ParameterCode.Write), UtilityPDU.PDU_ParameterCodeToString(response.Parameter.Code)))
                         Return
                     End If
-                    If response.Data.ErrorCode <> 255 Then 'See If the data return
+                    If response.Data.ErrorCode <> PDU_DataErrorCodes.NoError Then 'See If the data return
                         OnErrorResponse(getErrorString(response.Data.ErrorCode))
                         Return
                     End If
@@ -143,7 +143,7 @@ Namespace Driver
                         OnError(Risorse.TestiS7.PDU_BadType.FormatWith(UtilityPDU.PDU_ParameterCodeToString(PDU_ParameterCode.Write), UtilityPDU.PDU_ParameterCodeToString(response.Parameter.Code)))
                         Return
                     End If
-                    If response.Data.ErrorCode <> 255 Then 'See If the data return
+                    If response.Data.ErrorCode <> PDU_DataErrorCodes.NoError Then 'See If the data return
                         OnErrorResponse(getErrorString(response.Data.ErrorCode))
                         Return
                     End If
@@ -154,11 +154,11 @@ Namespace Driver
         Private Function getErrorString(ByVal errorCode As Byte) As String
             Dim errorString As String
             Select Case errorCode
-                Case &H5
+                Case PDU_DataErrorCodes.AddressOutOfRange
                     errorString = Risorse.TestiS7.PDU_AddressOutOfRange
-                Case &H7
+                Case PDU_DataErrorCodes.WriteDataSizeMismatch
                     errorString = Risorse.TestiS7.PDU_WriteDataSizeMismatch
-                Case &HA
+                Case PDU_DataErrorCodes.ItemNotAvailable
                     errorString = Risorse.TestiS7.PDU_ItemNotAvailable
                 Case Else
                     errorString = Risorse.TestiS7.PDU_DataError

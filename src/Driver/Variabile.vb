@@ -1688,7 +1688,7 @@ Public Class Variabile
             Dim area As Byte = CType(mTipo, Byte)
             Dim s As String = DriverProtocollo.ProtocolAreaToString(CType(area, ProtocolArea), Connessione.CpuType)
             ' Only area code 132 gets the DB number appended, and not on S7-200 type connections.
-            If area = 132 AndAlso Connessione.IsS7200Type = False Then
+            If area = ProtocolArea.DataBlock AndAlso Connessione.IsS7200Type = False Then
                 s = s & mDataBlock
             End If
 
@@ -1904,7 +1904,7 @@ Public Class Variabile
     Public ReadOnly Property IsWritable() As Boolean Implements IVariable.IsWritable
         Get
             ' Only the area with code 129 is treated as read-only.
-            Return Tipo <> 129
+            Return Tipo <> ProtocolArea.Input
         End Get
     End Property
 #End Region
