@@ -448,7 +448,7 @@ Module DriverProtocollo
         bcdval = DriverCommon.Integer2BCD(v)
         ' The divisions above keep the count at 999 or less, three BCD digits, so it stays below
         ' the base bits set here.
-        Return CType(Landador.Utils.Converter.Bytes_To_UShort(bcdval(0), bcdval(1)) Or mul, UInt16)
+        Return Landador.Utils.Converter.Bytes_To_UShort(bcdval(0), bcdval(1)) Or mul
 
     End Function
 

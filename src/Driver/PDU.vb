@@ -57,7 +57,7 @@ Friend Class PDU
 
                     ' The sum is done in Integer so that two UInt16 lengths cannot overflow, as 12
                     ' + 65535 + 65535 would. Both blocks are checked before any copy.
-                    If CInt(offset) + CInt(lenParameter) + CInt(lenData) > bytes.Length Then
+                    If offset + CInt(lenParameter) + CInt(lenData) > bytes.Length Then
                         Return Nothing
                     End If
 

@@ -47,8 +47,8 @@ Friend Class PDU_Parameter
                     param.RW_DataType = CType(bytes(5), PDU_DataTypes)
 
                     ' (6) item count 
-                    param.RW_Length = CUShort(Converter.Bytes_To_UShort(bytes(7), bytes(6)))
-                    param.RW_DB = CUShort(Converter.Bytes_To_UShort(bytes(9), bytes(8)))
+                    param.RW_Length = Converter.Bytes_To_UShort(bytes(7), bytes(6))
+                    param.RW_DB = Converter.Bytes_To_UShort(bytes(9), bytes(8))
                     param.RW_AreaCode = CType(bytes(10), ProtocolArea)
                     ' Byte 11 is the high word and bytes 12-13 the low word, so 0x01, 0x00, 0x08
                     ' gives 0x010008 = 65544.

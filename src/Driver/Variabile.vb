@@ -215,9 +215,7 @@ Public Class Variabile
         sr.Serialize(ms, Me)
 
         ms.Position = 0
-        Dim item As Variabile = DirectCast(sr.Deserialize(ms), Variabile)
-
-        Return item
+        Return DirectCast(sr.Deserialize(ms), Variabile)
     End Function
 
 #End Region
