@@ -619,19 +619,18 @@ Namespace Driver
             Dim [Var] As Variabile = mVariabiliOrdinate(mVariabileCorrente)
             mVariabileCorrente += mNumVariabili - 1
             variabileSuccessiva()
-            Dim msgError2 As String = msgError
             ' An empty batch logs and counts nothing.
             If mCurrentVars.Count Then
-                msgError2 &= " Var: " & mCurrentVars(0).Name
+                msgError &= " Var: " & mCurrentVars(0).Name
                 For jj As Integer = 1 To mCurrentVars.Count - 1
-                    msgError2 &= " - " & mCurrentVars(jj).Name
+                    msgError &= " - " & mCurrentVars(jj).Name
                 Next
                 For i As Integer = 0 To mCurrentVars.Count - 1
                     If Not mCurrentVars(i).Scrivi Then
                         mCurrentVars(i).Status = StatoEnum.Errore
                     End If
                 Next
-                Logger.WriteError(testoLog(msgError2), True)
+                Logger.WriteError(testoLog(msgError), True)
                 If mCurrentVars(0).InScrittura Then
                     mCounterWriteErrors += 1
                 Else
@@ -1673,7 +1672,6 @@ Namespace Driver
                 updateVarList(var)
                 ' The timeout is reapplied for every request.
                 mChannelPh.SetTimeout(mTimeout)
-                Dim varmio As Variabile = var
                 '       controlla che la connessione TCPIP sia aperta
                 If Not CType(mChannelPh, ChannelTCP).SocketConnected Then
                     '  se la connessione TCPIP è aperta effettua la richiesta di lettura o scrittura per le variabili
@@ -1681,10 +1679,10 @@ Namespace Driver
                     ' The socket dropped before the request went out. A write that was marked in
                     ' progress is cleared and its value is handed back through WriteValue before
                     ' reconnecting, so the pending value is not lost with the connection.
-                    If varmio.InScrittura Then
+                    If var.InScrittura Then
                         Dim valoreDaScrivere As Object = var.ValueToWrite
-                        varmio.InScrittura = False
-                        varmio.WriteValue(valoreDaScrivere)
+                        var.InScrittura = False
+                        var.WriteValue(valoreDaScrivere)
                     End If
                     Disconnetti()
                     Me.Connetti()
@@ -1693,17 +1691,17 @@ Namespace Driver
                 mNumComandi += 1
                 '       stabilisce in quale direzione spostarsi sulla lista delle variabili
                 '       direzione scrittura
-                If varmio.Scrivi Then
+                If var.Scrivi Then
                     '       conta le scritture e incrementa il tempo di inattività
                     mCounterWriteRequests += 1
-                    varmio.InScrittura = True
-                    If varmio.TipoDati = ProtocolDataType.TYPE_BOOL Then
+                    var.InScrittura = True
+                    If var.TipoDati = ProtocolDataType.TYPE_BOOL Then
                         ' Bit writes are addressed in bits: byte 5, bit 3 gives 5 * 8 + 3 = 43.
-                        mS7Protocol.WriteBit(CType(varmio.Tipo, ProtocolArea), varmio.DataBlock, varmio.Indirizzo * 8 + varmio.Bit, varmio.BytesToWrite)
+                        mS7Protocol.WriteBit(CType(var.Tipo, ProtocolArea), var.DataBlock, var.Indirizzo * 8 + var.Bit, var.BytesToWrite)
                     Else
-                        mS7Protocol.WriteBytes(CType(varmio.Tipo, ProtocolArea), varmio.DataBlock, varmio.Indirizzo, varmio.BytesToWrite)
+                        mS7Protocol.WriteBytes(CType(var.Tipo, ProtocolArea), var.DataBlock, var.Indirizzo, var.BytesToWrite)
                     End If
-                    Logger.WriteTrace(testoLog(Risorse.TestiCommon.ScritturaVariabile.FormatWith(varmio.Name, varmio.ValueToWrite.ToString)), True)
+                    Logger.WriteTrace(testoLog(Risorse.TestiCommon.ScritturaVariabile.FormatWith(var.Name, var.ValueToWrite.ToString)), True)
 
                 Else
                     '   continua col polling
@@ -1711,9 +1709,8 @@ Namespace Driver
                     ' direzione lettura
                     mCounterReadRequests += 1
                     ' mChannelPh inizializzato in if precedente (routine chiamante)
-                    mS7Protocol.ReadBytes(CType(varmio.Tipo, ProtocolArea), varmio.DataBlock, varmio.Indirizzo, mNumElem)
+                    mS7Protocol.ReadBytes(CType(var.Tipo, ProtocolArea), var.DataBlock, var.Indirizzo, mNumElem)
                 End If
-                varmio = Nothing
                 Return False
 
             Catch ex As Exception
