@@ -80,13 +80,13 @@ Namespace Driver
         End Property
 
         Protected Sub dataHandler(ByVal sender As Object, ByVal e As DriverIO.DataEventArgs)
-            ' Only replies to Counter or Timer reads are parsed with noHeaderLength False. Every
+            ' Only replies to Counter or Timer reads are parsed with isBitAddress False. Every
             ' other reply is parsed with True.
-            Dim noHeaderLength As Boolean = True
+            Dim isBitAddress As Boolean = True
             If mLastStep = StepS7.ReadBytes Then
-                If mLastArea = ProtocolArea.Counter OrElse mLastArea = ProtocolArea.Timer Then noHeaderLength = False
+                If mLastArea = ProtocolArea.Counter OrElse mLastArea = ProtocolArea.Timer Then isBitAddress = False
             End If
-            Dim response As PDU = PDU.GetFromBytes(e.Bytes, noHeaderLength)
+            Dim response As PDU = PDU.GetFromBytes(e.Bytes, isBitAddress)
 
             If response Is Nothing Then
                 OnError(Risorse.TestiS7.TPDU_ErrorWrongNumberBytes)
@@ -242,8 +242,8 @@ Namespace Driver
             mIsoTP.ConnectionRequest(sourceTSAP, destinationTSAP, TPDUsize)
         End Sub
 
-        Public Sub ReadBytes(ByVal dataType As ProtocolArea, ByVal dataBlock As UInt16, ByVal startAddess As Integer, ByVal count As UInt16)
-            mLastArea = dataType
+        Public Sub ReadBytes(ByVal area As ProtocolArea, ByVal dataBlock As UInt16, ByVal startAddress As Integer, ByVal count As UInt16)
+            mLastArea = area
             mLastStep = StepS7.ReadBytes
             Dim request As PDU = New PDU
             request.Type = PDU_Type.Type1
@@ -251,33 +251,33 @@ Namespace Driver
             request.Parameter = New PDU_Parameter(PDU_ParameterCode.Read)
             With request.Parameter
                 .RW_Requests = 1
-                If dataType = ProtocolArea.Counter Then
+                If area = ProtocolArea.Counter Then
                     .RW_DataType = PDU_DataTypes.Counter
-                ElseIf dataType = ProtocolArea.Timer Then
+                ElseIf area = ProtocolArea.Timer Then
                     .RW_DataType = PDU_DataTypes.Timer
                 Else
                     .RW_DataType = PDU_DataTypes.BYTE
                 End If
                 ' count is measured in elements of the RW_DataType set above.
                 .RW_Length = count
-                If dataType = ProtocolArea.DataBlock Then
+                If area = ProtocolArea.DataBlock Then
                     .RW_DB = dataBlock
                 Else
                     .RW_DB = 0     'Only Used With DataBlocks
                 End If
-                .RW_AreaCode = dataType
-                ' startAddess is a byte offset. Multiplying by 8 gives the field's bit address, so
+                .RW_AreaCode = area
+                ' startAddress is a byte offset. Multiplying by 8 gives the field's bit address, so
                 ' byte 10 becomes 80. Counters and timers are addressed by number, as in WriteBytes.
-                If dataType = ProtocolArea.Counter OrElse dataType = ProtocolArea.Timer Then
-                    .RW_StartAddress = startAddess
+                If area = ProtocolArea.Counter OrElse area = ProtocolArea.Timer Then
+                    .RW_StartAddress = startAddress
                 Else
-                    .RW_StartAddress = startAddess * 8
+                    .RW_StartAddress = startAddress * 8
                 End If
             End With
             mIsoTP.SendData(request.Bytes.ToArray)
         End Sub
 
-        Public Sub WriteBytes(ByVal dataType As ProtocolArea, ByVal dataBlock As UInt16, ByVal startAddess As Integer, ByVal bytes As Byte())
+        Public Sub WriteBytes(ByVal area As ProtocolArea, ByVal dataBlock As UInt16, ByVal startAddress As Integer, ByVal bytes As Byte())
             mLastStep = StepS7.WriteBytes
             Dim request As PDU = New PDU
             request.Type = PDU_Type.Type1
@@ -286,35 +286,35 @@ Namespace Driver
             With request
                 With .Parameter
                     .RW_Requests = 1
-                    If dataType = ProtocolArea.Counter Then
+                    If area = ProtocolArea.Counter Then
                         .RW_DataType = PDU_DataTypes.Counter
                         ' Counter and timer values take 2 bytes each, so 6 bytes give a length of
                         ' 3. Integer division means 5 bytes give 2.
                         .RW_Length = CUShort(bytes.Length \ 2)
                         ' Counters and timers are addressed by number without shifting. Other
                         ' areas use the byte address × 8.
-                        .RW_StartAddress = startAddess
-                    ElseIf dataType = ProtocolArea.Timer Then
+                        .RW_StartAddress = startAddress
+                    ElseIf area = ProtocolArea.Timer Then
                         .RW_DataType = PDU_DataTypes.Timer
                         .RW_Length = CUShort(bytes.Length \ 2)
-                        .RW_StartAddress = startAddess
+                        .RW_StartAddress = startAddress
                     Else
                         .RW_DataType = PDU_DataTypes.BYTE
                         .RW_Length = CUShort(bytes.Length)
-                        .RW_StartAddress = startAddess * 8
+                        .RW_StartAddress = startAddress * 8
                     End If
-                    If dataType = ProtocolArea.DataBlock Then
+                    If area = ProtocolArea.DataBlock Then
                         .RW_DB = dataBlock
                     Else
                         .RW_DB = 0     'Only Used With DataBlocks
                     End If
-                    .RW_AreaCode = dataType
+                    .RW_AreaCode = area
                 End With
 
                 .Data = New PDU_Data
                 With .Data
                     .ErrorCode = 0
-                    If dataType = ProtocolArea.Counter OrElse dataType = ProtocolArea.Timer Then
+                    If area = ProtocolArea.Counter OrElse area = ProtocolArea.Timer Then
                         ' With &H9 the data Length is in bytes. With &H4 it is in bits, so 4 bytes
                         ' give 32.
                         .DataKinds = &H9
@@ -330,7 +330,7 @@ Namespace Driver
             mIsoTP.SendData(request.Bytes.ToArray)
         End Sub
 
-        Public Sub WriteBit(ByVal dataType As ProtocolArea, ByVal dataBlock As UInt16, ByVal startAddess As Integer, ByVal bytes As Byte())
+        Public Sub WriteBit(ByVal area As ProtocolArea, ByVal dataBlock As UInt16, ByVal startAddress As Integer, ByVal bytes As Byte())
             mLastStep = StepS7.WriteBit
             Dim request As PDU = New PDU
             request.Type = PDU_Type.Type1
@@ -341,15 +341,15 @@ Namespace Driver
                     .RW_Requests = 1
                     .RW_DataType = PDU_DataTypes.BOOL
                     .RW_Length = CUShort(bytes.Length)
-                    If dataType = ProtocolArea.DataBlock Then
+                    If area = ProtocolArea.DataBlock Then
                         .RW_DB = dataBlock
                     Else
                         .RW_DB = 0     'Only Used With DataBlocks
                     End If
-                    .RW_AreaCode = dataType
+                    .RW_AreaCode = area
                     ' Unlike WriteBytes, the address is not multiplied by 8 here, so the caller
                     ' supplies it in the field's own units.
-                    .RW_StartAddress = startAddess
+                    .RW_StartAddress = startAddress
                 End With
 
                 .Data = New PDU_Data
