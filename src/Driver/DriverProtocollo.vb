@@ -211,8 +211,8 @@ Module DriverProtocollo
     End Function
 
     ''' <summary> Converte una valore in ns in una stringa LTIME per S7 </summary>
-    Public Function LTIME_To_String(ByVal ms As Long) As String
-        ' The value is in nanoseconds, whatever the parameter is called: three steps of 1000 give
+    Public Function LTIME_To_String(ByVal ns As Long) As String
+        ' The value is in nanoseconds: three steps of 1000 give
         ' ns, us and ms before seconds. Example: 1500 gives "T#1us500ns", and 0 gives "T#0ms".
         Dim sGiorni, sOre, sMinuti, sSecondi, sMillisecondi, sMicrosecondi, sNanosecondi, sTime, sNeg As String
         Dim bNonScrivere As Boolean
@@ -229,63 +229,63 @@ Module DriverProtocollo
         sTime = String.Empty
 
         bNonScrivere = True
-        If ms < 0 Then
+        If ns < 0 Then
             sNeg = "-"
-            ms = -ms
+            ns = -ns
         End If
 
 
         'Nanosecondi
-        iTemp = ms Mod 1000
+        iTemp = ns Mod 1000
         If iTemp <> 0 Then
             sNanosecondi = iTemp.ToString() + "ns"
             bNonScrivere = False
         End If
-        ms \= 1000
+        ns \= 1000
 
         'Microsecondi
-        iTemp = ms Mod 1000
+        iTemp = ns Mod 1000
         If iTemp <> 0 Then
             sMicrosecondi = iTemp.ToString() + "us"
             bNonScrivere = False
         End If
-        ms \= 1000
+        ns \= 1000
 
         'Millisecondi
-        iTemp = ms Mod 1000
+        iTemp = ns Mod 1000
         If iTemp <> 0 Then
             sMillisecondi = iTemp.ToString() + "ms"
             bNonScrivere = False
         End If
-        ms \= 1000
+        ns \= 1000
 
         'Secondi
-        iTemp = ms Mod 60
+        iTemp = ns Mod 60
         If iTemp <> 0 Then
             sSecondi = iTemp.ToString() + "s"
             bNonScrivere = False
         End If
-        ms \= 60
+        ns \= 60
 
         'Minuti
-        iTemp = ms Mod 60
+        iTemp = ns Mod 60
         If iTemp <> 0 Then
             sMinuti = iTemp.ToString() + "m"
             bNonScrivere = False
         End If
-        ms \= 60
+        ns \= 60
 
         'Ore
-        iTemp = ms Mod 24
+        iTemp = ns Mod 24
         If iTemp <> 0 Then
             sOre = iTemp.ToString() + "h"
             bNonScrivere = False
         End If
-        ms \= 24
+        ns \= 24
 
         'Giorni
-        If ms <> 0 Then
-            sGiorni = ms.ToString() + "d"
+        If ns <> 0 Then
+            sGiorni = ns.ToString() + "d"
             bNonScrivere = False
         End If
 
@@ -380,15 +380,15 @@ Module DriverProtocollo
 
         If s.Length > 0 Then Throw New System.Exception(Errore) 'La conversione è andata male
 
-        Dim ms As Long
+        Dim ns As Long
         ' Every step stays in Long. The largest accepted value, just under 25 days, is about
         ' 2.16e15 ns, far inside the Long range.
-        ms = (((((lNS_Days * 24 + lNS_Hours) * 60 + lNS_Minutes) * 60 + lNS_Seconds) * 1000 + lNS_Milliseconds) * 1000 + lNS_Microseconds) * 1000 + lNS_Nanoseconds
+        ns = (((((lNS_Days * 24 + lNS_Hours) * 60 + lNS_Minutes) * 60 + lNS_Seconds) * 1000 + lNS_Milliseconds) * 1000 + lNS_Microseconds) * 1000 + lNS_Nanoseconds
 
         If bIsNeg = True Then
-            ms = -ms
+            ns = -ns
         End If
-        Return ms
+        Return ns
     End Function
 
     Function S5Time_To_Millisecons(ByVal v As UInt16) As Integer
