@@ -2204,7 +2204,7 @@ Namespace Driver
             Return True
         End Function
 
-        Private Function WriteVarInternal1(var As VarInternal, ByRef newVal As Object) As Boolean Implements IParentObject.WriteVarInternal
+        Private Function IParentObject_WriteVarInternal(var As VarInternal, ByRef newVal As Object) As Boolean Implements IParentObject.WriteVarInternal
             Return WriteVarInternal([var], newVal)
         End Function
 #End Region

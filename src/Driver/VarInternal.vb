@@ -189,7 +189,7 @@ Namespace Driver
         ''' The interface member forwards to the Friend method, so both paths share one
         ''' implementation.
         ''' </summary>
-        Private Function WriteValue1(ByRef newValue As Object) As Boolean Implements IVariable.WriteValue
+        Private Function IVariable_WriteValue(ByRef newValue As Object) As Boolean Implements IVariable.WriteValue
             Return WriteValue(newValue)
         End Function
 
