@@ -62,9 +62,9 @@ Friend Class PDU
                     End If
 
                     If lenParameter > 0 Then
-                        Dim result(lenParameter - 1) As Byte
-                        Array.Copy(bytes, offset, result, 0, lenParameter)
-                        newPdu.Parameter = PDU_Parameter.GetFromBytes(result)
+                        Dim paramBuf(lenParameter - 1) As Byte
+                        Array.Copy(bytes, offset, paramBuf, 0, lenParameter)
+                        newPdu.Parameter = PDU_Parameter.GetFromBytes(paramBuf)
                     End If
 
                     If lenData > 0 Then

@@ -15,8 +15,8 @@ Friend Class Parameter
             res = New Parameter(code)
             ' The value size comes from the constructor, not the length byte at index + 1. The
             ' value starts at index + 2.
-            For loop_i As Integer = 0 To res.Value.Count - 1
-                res.Value(loop_i) = bytes(index + 1 + loop_i + 1)
+            For i As Integer = 0 To res.Value.Count - 1
+                res.Value(i) = bytes(index + 1 + i + 1)
             Next
         End If
         Return res

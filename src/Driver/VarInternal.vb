@@ -181,8 +181,8 @@ Namespace Driver
         Friend Function WriteValue(ByRef newValue As Object) As Boolean
             ' Without a parent the write returns False. Otherwise the parent decides the result.
             If mParent Is Nothing Then Return False
-            Dim setValue As IParentObject = mParent
-            Return setValue.WriteVarInternal(Me, newValue)
+            Dim parent As IParentObject = mParent
+            Return parent.WriteVarInternal(Me, newValue)
         End Function
 
         ''' <summary>
