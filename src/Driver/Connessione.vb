@@ -860,17 +860,17 @@ Namespace Driver
                             ' least as many elements as were read.
                             Case ProtocolDataType.TYPE_ARRAY_BYTE, ProtocolDataType.TYPE_ARRAY_USINT
                                 Array.Reverse(bytesValue)
-                                Dim value2() As Byte = bytesValue
+                                Dim readValue() As Byte = bytesValue
                                 Dim actValue() As Byte = CType(lista(varCounter).Value, Byte())
                                 changed = False
                                 For i As Integer = 0 To bytesValue.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -878,20 +878,20 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_SINT
                                 Array.Reverse(bytesValue)
-                                Dim value2(bytesValue.Length - 1) As SByte
+                                Dim readValue(bytesValue.Length - 1) As SByte
                                 For i As Integer = 0 To bytesValue.Length - 1
-                                    value2(i) = bytesValue(i).ToSByte
+                                    readValue(i) = bytesValue(i).ToSByte
                                 Next
                                 Dim actValue() As SByte = CType(lista(varCounter).Value, SByte())
                                 changed = False
                                 For i As Integer = 0 To bytesValue.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -903,15 +903,15 @@ Namespace Driver
                                 ' yields an empty string instead of reading past the slice.
                                 Array.Reverse(bytesValue)
                                 count = CInt(bytesValue(1)) 'operating length
-                                Dim value2 As String
+                                Dim readValue As String
                                 If count <= lista(varCounter).Length Then
-                                    value2 = ASCIIEncoding.ASCII.GetString(bytesValue, 2, count)
+                                    readValue = ASCIIEncoding.ASCII.GetString(bytesValue, 2, count)
                                 Else
-                                    value2 = String.Empty
+                                    readValue = String.Empty
                                 End If
-                                changed = value2 <> CStr(lista(varCounter).Value)
+                                changed = readValue <> CStr(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -922,15 +922,15 @@ Namespace Driver
                                 ' Wide string: the current length in characters is in bytes 2..3
                                 ' and the text starts at byte 4, 2 bytes per character.
                                 count = Landador.Utils.Converter.Bytes_To_Short(bytesValue(2), bytesValue(3)) 'operating length
-                                Dim value2 As String
+                                Dim readValue As String
                                 If count <= lista(varCounter).Length Then
-                                    value2 = UnicodeEncoding.Unicode.GetString(bytesValue, 4, count * 2)
+                                    readValue = UnicodeEncoding.Unicode.GetString(bytesValue, 4, count * 2)
                                 Else
-                                    value2 = String.Empty
+                                    readValue = String.Empty
                                 End If
-                                changed = value2 <> CStr(lista(varCounter).Value)
+                                changed = readValue <> CStr(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -938,63 +938,63 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_CHAR
                                 ' Only the first character of the decoded bytes is kept.
-                                Dim value2 As String = ASCIIEncoding.ASCII.GetString(bytesValue)(0)
-                                changed = value2 <> CStr(lista(varCounter).Value)
+                                Dim readValue As String = ASCIIEncoding.ASCII.GetString(bytesValue)(0)
+                                changed = readValue <> CStr(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
                             Case ProtocolDataType.TYPE_WCHAR
-                                Dim value2 As String = UnicodeEncoding.Unicode.GetString(bytesValue)(0)
-                                changed = value2 <> CStr(lista(varCounter).Value)
+                                Dim readValue As String = UnicodeEncoding.Unicode.GetString(bytesValue)(0)
+                                changed = readValue <> CStr(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_INT
-                                Dim value2 As Int16 = BitConverter.ToInt16(bytesValue, 0)
-                                changed = value2 <> CShort(lista(varCounter).Value)
+                                Dim readValue As Int16 = BitConverter.ToInt16(bytesValue, 0)
+                                changed = readValue <> CShort(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
                             Case ProtocolDataType.TYPE_ARRAY_INT
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As Int16
+                                Dim readValue(lista(varCounter).Length - 1) As Int16
                                 Dim valByte(1) As Byte
                                 ' Each element's two bytes are swapped into valByte so
                                 ' BitConverter reads them high byte first: 01 02 gives 258.
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     valByte(1) = bytesValue(i * 2)
                                     valByte(0) = bytesValue(i * 2 + 1)
-                                    value2(i) = BitConverter.ToInt16(valByte, 0)
+                                    readValue(i) = BitConverter.ToInt16(valByte, 0)
                                 Next
                                 Dim actValue() As Int16 = CType(lista(varCounter).Value, Int16())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
                             Case ProtocolDataType.TYPE_WORD, ProtocolDataType.TYPE_UINT
-                                Dim value2 As UInt16 = BitConverter.ToUInt16(bytesValue, 0)
-                                changed = value2 <> CUShort(lista(varCounter).Value)
+                                Dim readValue As UInt16 = BitConverter.ToUInt16(bytesValue, 0)
+                                changed = readValue <> CUShort(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1002,32 +1002,32 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_WORD, ProtocolDataType.TYPE_ARRAY_UINT
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As UInt16
+                                Dim readValue(lista(varCounter).Length - 1) As UInt16
                                 Dim valByte(1) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     valByte(1) = bytesValue(i * 2)
                                     valByte(0) = bytesValue(i * 2 + 1)
-                                    value2(i) = BitConverter.ToUInt16(valByte, 0)
+                                    readValue(i) = BitConverter.ToUInt16(valByte, 0)
                                 Next
                                 Dim actValue() As UInt16 = CType(lista(varCounter).Value, UInt16())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_DATE
-                                Dim value2 As UInt16 = BitConverter.ToUInt16(bytesValue, 0)
+                                Dim readValue As UInt16 = BitConverter.ToUInt16(bytesValue, 0)
                                 ' Day count from 1 January 1990: 366 gives 2 January 1991.
-                                Dim data As Date = New DateTime(1990, 1, 1).AddDays(value2)
+                                Dim data As Date = New DateTime(1990, 1, 1).AddDays(readValue)
                                 changed = (data <> CDate(lista(varCounter).Value))
                                 If sendData OrElse changed Then
                                     lista(varCounter).Value = data
@@ -1037,30 +1037,30 @@ Namespace Driver
                                 End If
 
                             Case ProtocolDataType.TYPE_LINT
-                                Dim value2 As Int64 = BitConverter.ToInt64(bytesValue, 0)
-                                changed = value2 <> CLng(lista(varCounter).Value)
+                                Dim readValue As Int64 = BitConverter.ToInt64(bytesValue, 0)
+                                changed = readValue <> CLng(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_LWORD, ProtocolDataType.TYPE_ULINT
-                                Dim value2 As UInt64 = BitConverter.ToUInt64(bytesValue, 0)
-                                changed = value2 <> CULng(lista(varCounter).Value)
+                                Dim readValue As UInt64 = BitConverter.ToUInt64(bytesValue, 0)
+                                changed = readValue <> CULng(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_DINT
-                                Dim value2 As Int32 = BitConverter.ToInt32(bytesValue, 0)
-                                changed = value2 <> CInt(lista(varCounter).Value)
+                                Dim readValue As Int32 = BitConverter.ToInt32(bytesValue, 0)
+                                changed = readValue <> CInt(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1068,25 +1068,25 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_DINT
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As Int32
+                                Dim readValue(lista(varCounter).Length - 1) As Int32
                                 Dim valByte(3) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     valByte(3) = bytesValue(i * 4)
                                     valByte(2) = bytesValue(i * 4 + 1)
                                     valByte(1) = bytesValue(i * 4 + 2)
                                     valByte(0) = bytesValue(i * 4 + 3)
-                                    value2(i) = BitConverter.ToInt32(valByte, 0)
+                                    readValue(i) = BitConverter.ToInt32(valByte, 0)
                                 Next
                                 Dim actValue() As Int32 = CType(lista(varCounter).Value, Int32())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1094,23 +1094,23 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_LINT
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As Int64
+                                Dim readValue(lista(varCounter).Length - 1) As Int64
                                 Dim valByte(7) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     Array.Copy(bytesValue, i * 8, valByte, 0, 8)
                                     Array.Reverse(valByte)
-                                    value2(i) = BitConverter.ToInt64(valByte, 0)
+                                    readValue(i) = BitConverter.ToInt64(valByte, 0)
                                 Next
                                 Dim actValue() As Int64 = CType(lista(varCounter).Value, Int64())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1118,48 +1118,48 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_LWORD, ProtocolDataType.TYPE_ARRAY_ULINT
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As UInt64
+                                Dim readValue(lista(varCounter).Length - 1) As UInt64
                                 Dim valByte(7) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     Array.Copy(bytesValue, i * 8, valByte, 0, 8)
                                     Array.Reverse(valByte)
-                                    value2(i) = BitConverter.ToUInt64(valByte, 0)
+                                    readValue(i) = BitConverter.ToUInt64(valByte, 0)
                                 Next
                                 Dim actValue() As UInt64 = CType(lista(varCounter).Value, UInt64())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_TIME_OF_DAY
-                                Dim value2 As Int32 = BitConverter.ToInt32(bytesValue, 0)  '  già in millisecondi
+                                Dim readValue As Int32 = BitConverter.ToInt32(bytesValue, 0)  '  già in millisecondi
                                 ' Milliseconds since midnight must be within 0 .. 86,399,999.
                                 ' Anything else is reported as out of range.
-                                If value2 < 0 OrElse value2 > MsDay - 1 Then
+                                If readValue < 0 OrElse readValue > MsDay - 1 Then
                                     Throw New Exception(Risorse.TestiS7.OutOfRange.FormatWith(CType(lista(varCounter).TipoDati, ProtocolDataType).ToString))
                                 End If
-                                changed = (value2 <> CInt(lista(varCounter).Value))
+                                changed = (readValue <> CInt(lista(varCounter).Value))
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_DATE_AND_LTIME
-                                Dim value2 As Int64 = BitConverter.ToInt64(bytesValue, 0)
-                                changed = value2 <> CLng(lista(varCounter).Value)
+                                Dim readValue As Int64 = BitConverter.ToInt64(bytesValue, 0)
+                                changed = readValue <> CLng(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1193,14 +1193,14 @@ Namespace Driver
                                 End If
 
                             Case ProtocolDataType.TYPE_LTIME_OF_DAY
-                                Dim value2 As Long = BitConverter.ToInt64(bytesValue, 0)
+                                Dim readValue As Long = BitConverter.ToInt64(bytesValue, 0)
                                 ' Nanoseconds since midnight must be within 0 .. NsDay - 1.
-                                If value2 < 0 OrElse value2 > NsDay - 1 Then
+                                If readValue < 0 OrElse readValue > NsDay - 1 Then
                                     Throw New Exception(Risorse.TestiS7.OutOfRange.FormatWith(CType(lista(varCounter).TipoDati, ProtocolDataType).ToString))
                                 End If
-                                changed = value2 <> CLng(lista(varCounter).Value)
+                                changed = readValue <> CLng(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1211,20 +1211,20 @@ Namespace Driver
                                 ' The project option chooses between a raw millisecond count and a
                                 ' text form.
                                 If LandadorApplication.Progetto.OpzioniProgetto.TimeFormatIsMS Then
-                                    Dim value2 As Int32    '  già in millisecondi
-                                    value2 = BitConverter.ToInt32(bytesValue, 0)
-                                    changed = (value2 <> CInt(lista(varCounter).Value))
+                                    Dim readValue As Int32    '  già in millisecondi
+                                    readValue = BitConverter.ToInt32(bytesValue, 0)
+                                    changed = (readValue <> CInt(lista(varCounter).Value))
                                     If sendData OrElse changed Then
-                                        lista(varCounter).Value = value2
+                                        lista(varCounter).Value = readValue
                                         lista(varCounter).Status = StatoEnum.Connesso
                                     Else
                                         lista(varCounter).SetLastReadTime()
                                     End If
                                 Else
-                                    Dim value2 As String = DriverProtocollo.TIME_To_String(BitConverter.ToInt32(bytesValue, 0))
-                                    changed = value2 <> CStr(lista(varCounter).Value)
+                                    Dim readValue As String = DriverProtocollo.TIME_To_String(BitConverter.ToInt32(bytesValue, 0))
+                                    changed = readValue <> CStr(lista(varCounter).Value)
                                     If sendData OrElse changed Then
-                                        lista(varCounter).Value = value2
+                                        lista(varCounter).Value = readValue
                                         lista(varCounter).Status = StatoEnum.Connesso
                                     Else
                                         lista(varCounter).SetLastReadTime()
@@ -1233,50 +1233,50 @@ Namespace Driver
                             Case ProtocolDataType.TYPE_LTIME
                                 If LandadorApplication.Progetto.OpzioniProgetto.TimeFormatIsMS Then
                                     'Modificato 02/04/2014 limite esteso a Long
-                                    Dim value2 As Long
-                                    value2 = BitConverter.ToInt64(bytesValue, 0)
-                                    changed = value2 <> CLng(lista(varCounter).Value)
+                                    Dim readValue As Long
+                                    readValue = BitConverter.ToInt64(bytesValue, 0)
+                                    changed = readValue <> CLng(lista(varCounter).Value)
                                     If sendData OrElse changed Then
-                                        lista(varCounter).Value = value2
+                                        lista(varCounter).Value = readValue
                                         lista(varCounter).Status = StatoEnum.Connesso
                                     Else
                                         lista(varCounter).SetLastReadTime()
                                     End If
                                 Else
-                                    Dim value2 As String = DriverProtocollo.LTIME_To_String(BitConverter.ToInt64(bytesValue, 0))
-                                    changed = value2 <> CStr(lista(varCounter).Value)
+                                    Dim readValue As String = DriverProtocollo.LTIME_To_String(BitConverter.ToInt64(bytesValue, 0))
+                                    changed = readValue <> CStr(lista(varCounter).Value)
                                     If sendData OrElse changed Then
-                                        lista(varCounter).Value = value2
+                                        lista(varCounter).Value = readValue
                                         lista(varCounter).Status = StatoEnum.Connesso
                                     Else
                                         lista(varCounter).SetLastReadTime()
                                     End If
                                 End If
                             Case ProtocolDataType.TYPE_S5TIME
-                                Dim value2 As Int32 = DriverProtocollo.S5Time_To_Millisecons(BitConverter.ToUInt16(bytesValue, 0))
-                                changed = value2 <> CInt(lista(varCounter).Value)
+                                Dim readValue As Int32 = DriverProtocollo.S5Time_To_Millisecons(BitConverter.ToUInt16(bytesValue, 0))
+                                changed = readValue <> CInt(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_BCD
-                                Dim value2 As Int32 = DriverCommon.BCD2Integer(bytesValue(0), bytesValue(1))
-                                changed = value2 <> CInt(lista(varCounter).Value)
+                                Dim readValue As Int32 = DriverCommon.BCD2Integer(bytesValue(0), bytesValue(1))
+                                changed = readValue <> CInt(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_DWORD, ProtocolDataType.TYPE_UDINT
-                                Dim value2 As UInt32 = BitConverter.ToUInt32(bytesValue, 0)
-                                changed = value2 <> CUInt(lista(varCounter).Value)
+                                Dim readValue As UInt32 = BitConverter.ToUInt32(bytesValue, 0)
+                                changed = readValue <> CUInt(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1284,25 +1284,25 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_DWORD, ProtocolDataType.TYPE_ARRAY_UDINT
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As UInt32
+                                Dim readValue(lista(varCounter).Length - 1) As UInt32
                                 Dim valByte(3) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     valByte(3) = bytesValue(i * 4)
                                     valByte(2) = bytesValue(i * 4 + 1)
                                     valByte(1) = bytesValue(i * 4 + 2)
                                     valByte(0) = bytesValue(i * 4 + 3)
-                                    value2(i) = BitConverter.ToUInt32(valByte, 0)
+                                    readValue(i) = BitConverter.ToUInt32(valByte, 0)
                                 Next
                                 Dim actValue() As UInt32 = CType(lista(varCounter).Value, UInt32())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1310,20 +1310,20 @@ Namespace Driver
 
 
                             Case ProtocolDataType.TYPE_REAL
-                                Dim value2 As Single = BitConverter.ToSingle(bytesValue, 0)
-                                changed = value2 <> CSng(lista(varCounter).Value)
+                                Dim readValue As Single = BitConverter.ToSingle(bytesValue, 0)
+                                changed = readValue <> CSng(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
                                 End If
 
                             Case ProtocolDataType.TYPE_LREAL
-                                Dim value2 As Double = BitConverter.ToDouble(bytesValue, 0)
-                                changed = value2 <> CDbl(lista(varCounter).Value)
+                                Dim readValue As Double = BitConverter.ToDouble(bytesValue, 0)
+                                changed = readValue <> CDbl(lista(varCounter).Value)
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1331,25 +1331,25 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_REAL
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As Single
+                                Dim readValue(lista(varCounter).Length - 1) As Single
                                 Dim valByte(3) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     valByte(3) = bytesValue(i * 4)
                                     valByte(2) = bytesValue(i * 4 + 1)
                                     valByte(1) = bytesValue(i * 4 + 2)
                                     valByte(0) = bytesValue(i * 4 + 3)
-                                    value2(i) = BitConverter.ToSingle(valByte, 0)
+                                    readValue(i) = BitConverter.ToSingle(valByte, 0)
                                 Next
                                 Dim actValue() As Single = CType(lista(varCounter).Value, Single())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
@@ -1357,23 +1357,23 @@ Namespace Driver
 
                             Case ProtocolDataType.TYPE_ARRAY_LREAL
                                 Array.Reverse(bytesValue)
-                                Dim value2(lista(varCounter).Length - 1) As Double
+                                Dim readValue(lista(varCounter).Length - 1) As Double
                                 Dim valByte(7) As Byte
-                                For i As Integer = 0 To value2.Length - 1
+                                For i As Integer = 0 To readValue.Length - 1
                                     Array.Copy(bytesValue, i * 8, valByte, 0, 8)
                                     Array.Reverse(valByte)
-                                    value2(i) = BitConverter.ToDouble(valByte, 0)
+                                    readValue(i) = BitConverter.ToDouble(valByte, 0)
                                 Next
                                 Dim actValue() As Double = CType(lista(varCounter).Value, Double())
                                 changed = False
-                                For i As Integer = 0 To value2.Length - 1
-                                    If value2(i) <> actValue(i) Then
+                                For i As Integer = 0 To readValue.Length - 1
+                                    If readValue(i) <> actValue(i) Then
                                         changed = True
                                         Exit For
                                     End If
                                 Next
                                 If sendData OrElse changed Then
-                                    lista(varCounter).Value = value2
+                                    lista(varCounter).Value = readValue
                                     lista(varCounter).Status = StatoEnum.Connesso
                                 Else
                                     lista(varCounter).SetLastReadTime()
