@@ -1855,10 +1855,10 @@ Public Class Variabile
             End If
             ' 36,000,000,000 ticks is one hour. The result is capped at 3,600,000 ms, which also
             ' keeps CInt from overflowing.
-            If _d.Ticks > 36000000000 Then
+            If _d.Ticks > TimeSpan.TicksPerHour Then
                 Return 3600000
             Else
-                Return CInt(_d.Ticks \ 10000)
+                Return CInt(_d.Ticks \ TimeSpan.TicksPerMillisecond)
             End If
         End Get
     End Property
