@@ -1848,17 +1848,17 @@ Public Class Variabile
             ' A cleared read time is DateTime.MinValue, so the elapsed time is huge and is capped
             ' below. If the clock has gone back, the negative span resets the time so the tag
             ' reads as overdue.
-            Dim _d As TimeSpan = Date.Now.Subtract(mLastReadTime)
-            If _d.Ticks < 0 Then
+            Dim elapsed As TimeSpan = Date.Now.Subtract(mLastReadTime)
+            If elapsed.Ticks < 0 Then
                 mLastReadTime = Nothing
-                _d = Date.Now.Subtract(mLastReadTime)
+                elapsed = Date.Now.Subtract(mLastReadTime)
             End If
             ' 36,000,000,000 ticks is one hour. The result is capped at 3,600,000 ms, which also
             ' keeps CInt from overflowing.
-            If _d.Ticks > TimeSpan.TicksPerHour Then
+            If elapsed.Ticks > TimeSpan.TicksPerHour Then
                 Return 3600000
             Else
-                Return CInt(_d.Ticks \ TimeSpan.TicksPerMillisecond)
+                Return CInt(elapsed.Ticks \ TimeSpan.TicksPerMillisecond)
             End If
         End Get
     End Property
