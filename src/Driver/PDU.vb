@@ -57,14 +57,14 @@ Friend Class PDU
 
                     ' The sum is done in Integer so that two UInt16 lengths cannot overflow, as 12
                     ' + 65535 + 65535 would. Both blocks are checked before any copy.
-                    If CInt(offset) + CInt(lenParameter) + CInt(lenData) > bytes.Length Then
+                    If offset + CInt(lenParameter) + CInt(lenData) > bytes.Length Then
                         Return Nothing
                     End If
 
                     If lenParameter > 0 Then
-                        Dim result(lenParameter - 1) As Byte
-                        Array.Copy(bytes, offset, result, 0, lenParameter)
-                        newPdu.Parameter = PDU_Parameter.GetFromBytes(result)
+                        Dim paramBuf(lenParameter - 1) As Byte
+                        Array.Copy(bytes, offset, paramBuf, 0, lenParameter)
+                        newPdu.Parameter = PDU_Parameter.GetFromBytes(paramBuf)
                     End If
 
                     If lenData > 0 Then

@@ -181,15 +181,15 @@ Namespace Driver
         Friend Function WriteValue(ByRef newValue As Object) As Boolean
             ' Without a parent the write returns False. Otherwise the parent decides the result.
             If mParent Is Nothing Then Return False
-            Dim setValue As IParentObject = mParent
-            Return setValue.WriteVarInternal(Me, newValue)
+            Dim parent As IParentObject = mParent
+            Return parent.WriteVarInternal(Me, newValue)
         End Function
 
         ''' <summary>
         ''' The interface member forwards to the Friend method, so both paths share one
         ''' implementation.
         ''' </summary>
-        Private Function WriteValue1(ByRef newValue As Object) As Boolean Implements IVariable.WriteValue
+        Private Function IVariable_WriteValue(ByRef newValue As Object) As Boolean Implements IVariable.WriteValue
             Return WriteValue(newValue)
         End Function
 

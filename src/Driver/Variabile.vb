@@ -215,9 +215,7 @@ Public Class Variabile
         sr.Serialize(ms, Me)
 
         ms.Position = 0
-        Dim item As Variabile = DirectCast(sr.Deserialize(ms), Variabile)
-
-        Return item
+        Return DirectCast(sr.Deserialize(ms), Variabile)
     End Function
 
 #End Region
@@ -1688,7 +1686,7 @@ Public Class Variabile
             Dim area As Byte = CType(mTipo, Byte)
             Dim s As String = DriverProtocollo.ProtocolAreaToString(CType(area, ProtocolArea), Connessione.CpuType)
             ' Only area code 132 gets the DB number appended, and not on S7-200 type connections.
-            If area = 132 AndAlso Connessione.IsS7200Type = False Then
+            If area = ProtocolArea.DataBlock AndAlso Connessione.IsS7200Type = False Then
                 s = s & mDataBlock
             End If
 
@@ -1850,17 +1848,17 @@ Public Class Variabile
             ' A cleared read time is DateTime.MinValue, so the elapsed time is huge and is capped
             ' below. If the clock has gone back, the negative span resets the time so the tag
             ' reads as overdue.
-            Dim _d As TimeSpan = Date.Now.Subtract(mLastReadTime)
-            If _d.Ticks < 0 Then
+            Dim elapsed As TimeSpan = Date.Now.Subtract(mLastReadTime)
+            If elapsed.Ticks < 0 Then
                 mLastReadTime = Nothing
-                _d = Date.Now.Subtract(mLastReadTime)
+                elapsed = Date.Now.Subtract(mLastReadTime)
             End If
             ' 36,000,000,000 ticks is one hour. The result is capped at 3,600,000 ms, which also
             ' keeps CInt from overflowing.
-            If _d.Ticks > 36000000000 Then
+            If elapsed.Ticks > TimeSpan.TicksPerHour Then
                 Return 3600000
             Else
-                Return CInt(_d.Ticks \ 10000)
+                Return CInt(elapsed.Ticks \ TimeSpan.TicksPerMillisecond)
             End If
         End Get
     End Property
@@ -1904,7 +1902,7 @@ Public Class Variabile
     Public ReadOnly Property IsWritable() As Boolean Implements IVariable.IsWritable
         Get
             ' Only the area with code 129 is treated as read-only.
-            Return Tipo <> 129
+            Return Tipo <> ProtocolArea.Input
         End Get
     End Property
 #End Region
